@@ -1,0 +1,79 @@
+Imports App.Holders
+
+Partial Public Class frmOptions
+    Inherits System.Windows.Forms.Form
+
+    Private Sub CheckConfigurationOnLoad(sender As Object, e As EventArgs)
+        ' The password is only changed when the typed current password matches the stored one;
+        ' whether case is ignored comes from a resource flag, which counts as true when nonzero.
+        If String.Compare(App.Configuration.Password, txtCurrentPassword.Text, ResourceReader.ReadInt(6408) <> 0) = 0 Then
+            If String.Compare(txtNewPassword.Text, txtConfirmPassword.Text, ResourceReader.ReadInt(6412) <> 0) = 0 Then
+                App.Configuration.Password = txtNewPassword.Text
+                Dim Saved As Boolean = App.Configuration.Write()
+                ' The fields are cleared after the write, so another change needs the current
+                ' password typed again.
+                txtCurrentPassword.Text = Nothing
+                txtNewPassword.Text = Nothing
+                txtConfirmPassword.Text = Nothing
+            Else
+                Dim R As DialogResult = MessageBox.Show(Messages.HardwareChanged_Body, Messages.HardwareChanged_Title, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2, CType(ResourceReader.ReadInt(6428), MessageBoxOptions))
+            End If
+        Else
+            Dim R As DialogResult = MessageBox.Show(Messages.InvalidConfig_Body, Messages.HardwareChanged_Title, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, CType(ResourceReader.ReadInt(6444), MessageBoxOptions))
+        End If
+    End Sub
+
+    Private Sub OkButton_Click(sender As Object, e As EventArgs)
+        ' SaveSettings runs, and the dialog closes with OK, only when validation succeeds;
+        ' otherwise the form stays open.
+        If ValidateAndSave() Then
+            SaveSettings()
+            Me.DialogResult = DialogResult.OK
+        End If
+    End Sub
+
+    Private Sub CancelButton_Click(sender As Object, e As EventArgs)
+        Me.DialogResult = DialogResult.Cancel
+    End Sub
+
+    Public Sub mValidator_MovingFocusToControl(Ctrl As Control)
+        ' TryCast gives Nothing when the control does not sit directly on a TabPage.
+        SelectTab(TryCast(Ctrl.Parent, TabPage), Nothing)
+    End Sub
+
+    Private Sub InitializeBindings()
+        _formValidator.RegisterControl(txtRequestTimeout, App.Configuration.RequestTimeout, ResourceReader.ReadDouble(6456), ResourceReader.ReadDouble(6464), ResourceReader.ReadInt(6472), False, False)
+        _formValidator.RegisterControl(txtPingTimeout, App.Configuration.PingTimeout, ResourceReader.ReadDouble(6484), ResourceReader.ReadDouble(6492), ResourceReader.ReadInt(6500), False, False)
+
+        txtLogLevel.Text = App.Configuration.LogLevel.ToString()
+        _formValidator.RegisterControl(txtRetryCount, App.Configuration.RetryCount, ResourceReader.ReadInt(6512), ResourceReader.ReadInt(6516), False, False)
+
+        ' FindStringExact returns -1 for an unknown language, which leaves nothing selected.
+        cboLanguage.SelectedIndex = cboLanguage.FindStringExact(App.Configuration.Language)
+
+        ' Without a controller the port range comes from resources, and the option is unchecked
+        ' and locked.
+        If _mxeControl Is Nothing Then
+            _formValidator.RegisterControl(txtComPort, App.Configuration.ComPort, ResourceReader.ReadDouble(6528), ResourceReader.ReadDouble(6536), ResourceReader.ReadInt(6544), False, False)
+
+            chkUseMXeControl.Checked = False
+            chkUseMXeControl.Enabled = False
+        Else
+            ' With a controller the allowed port range follows that controller's limits.
+            _formValidator.RegisterControl(txtComPort, App.Configuration.ComPort, _mxeControl.MinimumPort, _mxeControl.MaximumPort, ResourceReader.ReadInt(6564), False, False)
+        End If
+
+        _formValidator.RegisterControl(txtXmlTemplate, App.Configuration.XmlTemplatePath)
+        _formValidator.RegisterControl(txtXmlOutput, App.Configuration.XmlOutputPath)
+        chkAutoReconnect.Checked = (If(App.Configuration.AutoReconnect, 1, 0) = ResourceReader.ReadInt(6576))
+
+        _formValidator.RegisterControl(txtDatabase, App.Configuration.DatabasePath)
+        _formValidator.RegisterControl(txtAltDatabase, App.Configuration.AltDatabasePath)
+        chkLengthPrefix.Checked = (If(App.Configuration.EthernetLengthPrefix, 1, 0) = ResourceReader.ReadInt(6580))
+
+        'Preserve current database connections
+        _cachedFirstValue = ConfigPaths.BuildPrimaryConnectionString()
+        _cachedSecondValue = ConfigPaths.BuildSecondaryConnectionString()
+    End Sub
+
+End Class

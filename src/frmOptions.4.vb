@@ -1,0 +1,155 @@
+Imports System.Data.SQLite
+Imports DevExpress.XtraEditors
+Imports RenleTro
+Imports RenleTro.Banjo
+Imports RenleTro.Banjo.Data
+
+Partial Public Class frmOptions
+    Inherits Form
+
+    ''' <summary>
+    ''' Checks run in a fixed order and stop at the first failure that blocks. Four hard errors come
+    ''' first, then the primary and secondary server settings, where answering Yes lets the operator
+    ''' go on. Returns True only when every check passed or was accepted.
+    ''' </summary>
+    Private Function ValidateAndSave() As Boolean
+
+        ' No database connection
+        If Not Me._formValidator.isValid(Me.docmDatabaseApplication) Then
+
+            ' In these four checks False is returned whichever button is pressed. Only the first
+            ' failing setting is reported and focused.
+            Dim result = MessageBox.Show(strings.options__cannotConnectApplication, strings.options__invalidSetting, MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
+            ' The status text is appended to, not replaced, so each failed attempt adds another
+            ' message to lblStatus.
+            Me.lblStatus.Text = Me.lblStatus.Text & strings.options__statusApplicationDatabase
+            Me.docmDatabaseApplication.Focus()
+            Return False
+
+            ' SQLite database cannot be used
+        ElseIf Not Me._formValidator.isValid(Me.docmDatabaseSqlite) Then
+
+            Dim result = MessageBox.Show(strings.options__cannotConnectDatabase, strings.options__invalidSetting, MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
+            Me.lblStatus.Text = Me.lblStatus.Text & strings.options__statusInvalidSetting
+            Me.docmDatabaseSqlite.Focus()
+            Return False
+
+            ' RFID printer
+        ElseIf Not Me._formValidator.isValid(Me.docmPrintingRfid) Then
+
+            Dim result = MessageBox.Show(strings.options__rfidPrinterMissing, strings.options__invalidSetting, MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
+            Me.lblStatus.Text = Me.lblStatus.Text & strings.options__statusInvalidSetting
+            Me.docmPrintingRfid.Focus()
+            Return False
+
+            ' Widget printer
+        ElseIf Not Me._formValidator.isValid(Me.docmPrintingWidget) Then
+
+            Dim result = MessageBox.Show(strings.options__widgetPrinterMissing, strings.options__invalidSetting, MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
+            Me.lblStatus.Text = Me.lblStatus.Text & strings.options__statusWidgetPrinter
+            Me.docmPrintingWidget.Focus()
+            Return False
+
+        Else
+
+            ' Primary server
+            If Not Me._formValidator.isValid(Me.txtPrimaryServer) Then
+                ' Success only if the user wants to continue anyway
+                If MessageBox.Show(strings.options__primaryServerMissing, strings.options__confirmSettings, MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then
+                    ' The server and database checks call ResetButtons(btnSave) before returning
+                    ' False. The four checks above do not.
+                    Me.ResetButtons(Me.btnSave)
+                    Me.txtPrimaryServer.Focus()
+                    Return False
+                End If
+            End If
+
+            If Not Me._formValidator.isValid(Me.txtPrimaryDatabase) Then
+                ' Success only if the user wants to continue anyway
+                If MessageBox.Show(strings.options__primaryDatabaseMissing, strings.options__confirmSettings, MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then
+                    Me.ResetButtons(Me.btnSave)
+                    Me.txtPrimaryDatabase.Focus()
+                    Return False
+                End If
+            End If
+
+            ' User and password are checked only when credentials are enabled. A missing one
+            ' blocks with an OK-only error, unlike the server and database warnings.
+            If Me.chkPrimaryUseCredentials.Checked Then
+                If Not Me._formValidator.isValid(Me.txtPrimaryUser) Then
+                    Dim result = MessageBox.Show(strings.options__primaryUserMissing, strings.options__invalidSetting, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Me.ResetButtons(Me.btnSave)
+                    Me.txtPrimaryUser.Focus()
+                    Return False
+                End If
+                If Not Me._formValidator.isValid(Me.txtPrimaryPassword) Then
+                    MessageBox.Show(strings.options__primaryPasswordMissing, strings.options__invalidSetting, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Me.ResetButtons(Me.btnSave)
+                    Me.txtPrimaryPassword.Focus()
+                    Return False
+                End If
+            End If
+
+            ' Primary connection changed
+            If String.Compare(Me._cachedFirstValue, Me.BuildPrimaryConnectionString(), False) <> 0 AndAlso MessageBox.Show(strings.options__primaryConnectionChanged, strings.options__confirmSettings, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly) <> DialogResult.Yes Then
+                ' Declining a changed primary connection stops before any secondary check runs.
+                ' AndAlso shows the prompt only when the built string differs, so an unchanged
+                ' connection never asks.
+                Me.ResetButtons(Me.btnSave)
+                Me.txtPrimaryServer.Focus()
+                Return False
+            Else
+
+                ' Secondary server
+                If Not Me._formValidator.isValid(Me.txtSecondaryServer) Then
+                    ' Success only if the user wants to continue anyway
+                    If MessageBox.Show(strings.options__secondaryServerMissing, strings.options__confirmSettings, MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then
+                        Me.ResetButtons(Me.btnSave)
+                        Me.txtSecondaryServer.Focus()
+                        Return False
+                    End If
+                End If
+
+                If Not Me._formValidator.isValid(Me.txtSecondaryDatabase) Then
+                    ' Success only if the user wants to continue anyway
+                    If MessageBox.Show(strings.options__secondaryDatabaseMissing, strings.options__confirmSettings, MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then
+                        Me.ResetButtons(Me.btnSave)
+                        Me.txtSecondaryDatabase.Focus()
+                        Return False
+                    End If
+                End If
+
+                If Me.chkSecondaryUseCredentials.Checked Then
+                    If Not Me._formValidator.isValid(Me.txtSecondaryUser) Then
+                        Dim result = MessageBox.Show(strings.options__secondaryUserMissing, strings.options__invalidSetting, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        Me.ResetButtons(Me.btnSave)
+                        Me.txtSecondaryUser.Focus()
+                        Return False
+                    End If
+                    If Not Me._formValidator.isValid(Me.txtSecondaryPassword) Then
+                        MessageBox.Show(strings.options__secondaryPasswordMissing, strings.options__invalidSetting, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        Me.ResetButtons(Me.btnSave)
+                        Me.txtSecondaryPassword.Focus()
+                        Return False
+                    End If
+                End If
+
+                ' Secondary connection changed
+                If String.Compare(Me._cachedSecondValue, Me.BuildSecondaryConnectionString(), False) <> 0 Then
+                    ' The comparison is case-sensitive, so a change only in letter case still asks
+                    ' for confirmation.
+                    If MessageBox.Show(strings.options__secondaryConnectionChanged, strings.options__confirmSettings, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly) <> DialogResult.Yes Then
+                        Me.ResetButtons(Me.btnSave)
+                        Me.txtSecondaryServer.Focus()
+                        Return False
+                    End If
+                End If
+
+                ' Reached only after every hard check passed and every warning was accepted or
+                ' never raised.
+                Return True
+            End If
+        End If
+    End Function
+
+End Class
