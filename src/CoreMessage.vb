@@ -1,6 +1,6 @@
 Public MustInherit Class CoreMessage
 
-    Public ErrCode As ErrorCode = ErrorCode.NONE
+    Public ErrCode As ErrorCode = ErrorCode.Success
     Public ErrMsg As String = ""
 
     Sub New()
@@ -27,14 +27,14 @@ Public MustInherit Class CoreMessage
     End Sub
 
     Public Sub ClearError()
-        Me.ErrCode = ErrorCode.NONE
+        Me.ErrCode = ErrorCode.Success
         Me.ErrMsg = ""
     End Sub
 
     Public ReadOnly Property IsError As Boolean
         Get
             ' Only codes ordered above NONE count as errors; lower codes leave IsError false.
-            Return Me.ErrCode > ErrorCode.NONE
+            Return Me.ErrCode > ErrorCode.Success
         End Get
     End Property
 

@@ -1,8 +1,8 @@
 Imports System.Data.SqlClient
 Imports System.Threading
 Imports App.Holders
-Imports RenleTro.Banjo
-Imports RenleTro.Logger
+Imports NorthernApex.Banjo
+Imports NorthernApex.Logger
 
 Partial Public Class DBManager
     Public Const GalaxyTrackDB_ServiceName = "GlxyTrk DB"
@@ -41,7 +41,7 @@ Partial Public Class DBManager
                 ' Success needs both the open and the insert to succeed. Each failure gets its
                 ' own error code.
                 If InsertTagObservation(conn, TagObs) Then
-                    Result.SetSuccess()
+                    Result.ClearError()
                 Else
                     Result.SetError(CType(ResourceReader.ReadInt(172), ErrorCode), StringResources.GetString(1282))
                 End If
@@ -52,6 +52,39 @@ Partial Public Class DBManager
         sw.Stop()
         Call Log(CType(ResourceReader.ReadInt(180), LogLevel), StringResources.GetString(1416), New Object() {TagObs.ToString(), sw.ElapsedMilliseconds.ToString()})
         Return Result
+    End Function
+
+    ''' <summary>
+    ''' Reads the job's order, parent part and quantity into Result, or sets its error when no job has
+    ''' that number.
+    ''' </summary>
+    Private Shared Sub LookupJob(conn As SqlConnection, JobNo As String, Result As BanjoJob)
+        Using cmd As New SqlCommand("select JobOrder, fparent, fquantity from BanjoJob where JobOrder = @JobNo", conn)
+            cmd.Parameters.AddWithValue("@JobNo", If(JobNo, ""))
+            Using rdr As SqlDataReader = cmd.ExecuteReader()
+                If rdr.Read() Then
+                    Result.JobOrder = CStr(rdr("JobOrder"))
+                    Result.fparent = CStr(rdr("fparent"))
+                    Result.fquantity = CDbl(rdr("fquantity"))
+                    Result.ClearError()
+                Else
+                    Result.SetError(ErrorCode.OrderDoesNotExist, String.Format("Job {0} does not exist.", JobNo))
+                End If
+            End Using
+        End Using
+    End Sub
+
+    Private Shared Function InsertTagObservation(conn As SqlConnection, TagObs As TagObservation) As Boolean
+        Using cmd As New SqlCommand("insert into TagObservation (ObservationDate, EPCData, RFIDTID, Antenna, StationName, ObsType, ErrorCode) values (@ObservationDate, @EPCData, @RFIDTID, @Antenna, @StationName, @ObsType, @ErrorCode)", conn)
+            cmd.Parameters.AddWithValue("@ObservationDate", TagObs.ObservationDate)
+            cmd.Parameters.AddWithValue("@EPCData", If(CObj(TagObs.EPCData), DBNull.Value))
+            cmd.Parameters.AddWithValue("@RFIDTID", If(CObj(TagObs.RFIDTID), DBNull.Value))
+            cmd.Parameters.AddWithValue("@Antenna", TagObs.Antenna)
+            cmd.Parameters.AddWithValue("@StationName", If(CObj(TagObs.StationName), DBNull.Value))
+            cmd.Parameters.AddWithValue("@ObsType", TagObs.ObsTypeAsString)
+            cmd.Parameters.AddWithValue("@ErrorCode", TagObs.ErrorCode)
+            Return cmd.ExecuteNonQuery() = 1
+        End Using
     End Function
 
     Friend Shared Async Function CheckConnectionAsync(ConnectionString As String, cancellationToken As CancellationToken) As Task(Of Boolean)
@@ -98,16 +131,16 @@ Partial Public Class DBManager
     End Function
 
     Private Shared Sub SetStatusFromConnection(SS As ServiceStatus, cs As Boolean, ErrMsg As String)
-        Dim CS2 = ServiceStatus.ServiceState.OutlookAONotPresent
+        Dim CS2 = ServiceStatus.ServiceState.Unknown
         SS.ErrMsg = ErrMsg
 
         If cs Then
-            CS2 = ServiceStatus.ServiceState.Ready
+            CS2 = ServiceStatus.ServiceState.Open
         Else
-            CS2 = ServiceStatus.ServiceState.Not_Ready
+            CS2 = ServiceStatus.ServiceState.Closed
         End If
 
-        ' The event fires only on a Ready/Not_Ready transition, so repeated failures do not
+        ' The event fires only on an Open/Closed transition, so repeated failures do not
         ' re-raise it, but ErrMsg above is still overwritten on every call.
         If Not (SS.State = CS2) Then
             SS.State = CS2
@@ -143,9 +176,9 @@ Partial Public Class DBManager
         ' running, so callers never block on a service this class does not track.
         Select Case cs
             Case GalaxyTrackDB_ServiceName
-                Return GalaxyTrack_Db_Status.State = ServiceStatus.ServiceState.Ready
+                Return GalaxyTrack_Db_Status.State = ServiceStatus.ServiceState.Open
             Case BanjoDB_ServiceName
-                Return BanjoDBStatus.State = ServiceStatus.ServiceState.Ready
+                Return BanjoDBStatus.State = ServiceStatus.ServiceState.Open
             Case Else
                 Return True
         End Select

@@ -11,5 +11,6 @@ Public Enum ErrorCode As Integer
     NoResponse = 6
     BaseNotAuthorized = 7
 
+    SQLITE_ROW = 100
     Unknown = 255
 End Enum

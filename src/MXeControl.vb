@@ -175,7 +175,7 @@ Public Class MXeControl
         End Sub
         Public Sub New(EventId As CtrlEventId, Data As Object)
             Me.EventId = EventId
-            Me.Data = Data.SafeObject
+            Me.Data = SafeObject(Data)
         End Sub
         Public Overrides Function ToString() As String
             Dim rVal As String = EventId.ToString
@@ -185,6 +185,25 @@ Public Class MXeControl
             Return rVal
         End Function
     End Class
+
+    ''' <summary>
+    ''' Creates the command queue, the events and the process timeout timer; the reader thread starts
+    ''' on Connect or ConnectMoxy.
+    ''' </summary>
+    Public Sub New()
+        mCommandQueue = New Utility.BlockingQueue(Of CtrlEvent)
+        mWriteTagEvent = New System.Threading.ManualResetEvent(False)
+        mPollReaderEvent = New System.Threading.ManualResetEvent(False)
+        mReadTagStopped = New System.Threading.AutoResetEvent(False)
+        mWriteTagStopped = New System.Threading.AutoResetEvent(False)
+        mConfigurationChangeEvent = New System.Threading.ManualResetEvent(False)
+        ' A process that runs past its timeout is ended on the reader thread by ProcessTimeout.
+        mProcessTimeOutTimer = New System.Threading.Timer(Sub(State) mCommandQueue.Enqueue(New CtrlEvent(CtrlEventId.ProcessTimeout)), Nothing, System.Threading.Timeout.Infinite, System.Threading.Timeout.Infinite)
+        BaudRateList = New List(Of Integer) From {9600, 19200, 38400, 57600, 115200, 230400}
+        mWriteTagMgr = New WriteTagManager
+        mWakeupInterval = DEFAULT_WAKEUP_INTERVAL_MS
+        mIsIdle = True
+    End Sub
 
     Public Overrides ReadOnly Property Name As String
         Get
@@ -731,9 +750,9 @@ Public Class MXeControl
                     If TagsFound.Count > 1 Then
                         ' More than one tag in the field
                         MultiRec = Nothing
-                        If Not String.IsNullOrEmpty(mActivationKey) AndAlso mWriteTagMgr.Contains(mActivationKey) Then
-                            MultiRec = mWriteTagMgr.GetRecord(mActivationKey)
-                            MultiRec.StatusDetail = StringResources.GetString(13309) & TagsFound.Count.ToString
+                        If Not String.IsNullOrEmpty(mActivationKey) AndAlso mWriteTagMgr.ContainsKey(mActivationKey) Then
+                            MultiRec = mWriteTagMgr(mActivationKey)
+                            MultiRec.LastError = StringResources.GetString(13309) & TagsFound.Count.ToString
                             MultiRec.ErrorCode = CType(ResourceReader.ReadInt(7416), TagRecord.TagError)
                         Else
                             MultiRec = New TagRecord(StringResources.GetString(13309) & TagsFound.Count.ToString, CType(ResourceReader.ReadInt(7420), TagRecord.TagError))
@@ -752,10 +771,10 @@ Public Class MXeControl
                     If Not String.IsNullOrEmpty(mActivationKey) Then
                         If String.Compare(mActivationKey, Tag.EPCString, ResourceReader.ReadInt(7432) <> 0) <> 0 Then
                             LogMessage(CType(ResourceReader.ReadInt(7436), Logger.LogLevel), StringResources.GetString(13366), mActivationKey, Tag.EPCString)
-                            If mWriteTagMgr.Contains(mActivationKey) Then
-                                TagRec = mWriteTagMgr.GetRecord(mActivationKey)
+                            If mWriteTagMgr.ContainsKey(mActivationKey) Then
+                                TagRec = mWriteTagMgr(mActivationKey)
                                 TagRec.ErrorCode = CType(ResourceReader.ReadInt(7452), TagRecord.TagError)
-                                TagRec.StatusDetail = StringResources.GetString(13475) & TagRec.Key & StringResources.GetString(13562) & Tag.EPCString
+                                TagRec.LastError = StringResources.GetString(13475) & TagRec.Key & StringResources.GetString(13562) & Tag.EPCString
                             Else
                                 TagRec = New TagRecord(StringResources.GetString(13581) & mActivationKey & StringResources.GetString(13562) & Tag.EPCString, CType(ResourceReader.ReadInt(7456), TagRecord.TagError))
                             End If
@@ -765,18 +784,18 @@ Public Class MXeControl
                             Return rVal
                         End If
                     End If
-                    If Not mWriteTagMgr.Contains(Tag.EPCString) Then
+                    If Not mWriteTagMgr.ContainsKey(Tag.EPCString) Then
                         Call HandleTagWriteNewTag(Tag)
                         IsNewTag = True
                     End If
-                    TagRec = mWriteTagMgr.GetRecord(Tag.EPCString)
+                    TagRec = mWriteTagMgr(Tag.EPCString)
                     mActivationKey = Tag.EPCString
                     If Not IsNewTag Then
                         ' The stored status is shifted by a resource offset, so the cases below
                         ' are 0 to 5 relative to it.
-                        Select Case CInt(TagRec.TagUpdateStatus) - ResourceReader.ReadInt(7468)
+                        Select Case CInt(TagRec.Status) - ResourceReader.ReadInt(7468)
                             Case 3
-                                TagRec.StatusDetail = StringResources.GetString(13670)
+                                TagRec.LastError = StringResources.GetString(13670)
                                 TagRec.ErrorCode = CType(ResourceReader.ReadInt(7472), TagRecord.TagError)
                                 mActivationKey = Nothing
                                 Call CompleteTagWrite(TagRec)
@@ -786,25 +805,25 @@ Public Class MXeControl
                             Case 0, 1
                                 ' IsEpcEqualOnBitCount performs the write, and its success picks
                                 ' the status the next pass acts on.
-                                If IsEpcEqualOnBitCount(TagRec.CurrentBinaryEpc, TagRec.NewEPC.AsWords) Then
-                                    TagRec.TagUpdateStatus = CType(ResourceReader.ReadInt(7476), TagRecord.TagStatus)
+                                If IsEpcEqualOnBitCount(TagRec.CurrentBinaryEpc, TagRec.NewTag.AsWords) Then
+                                    TagRec.Status = CType(ResourceReader.ReadInt(7476), TagRecord.TagStatus)
                                 Else
-                                    TagRec.TagUpdateStatus = CType(ResourceReader.ReadInt(7480), TagRecord.TagStatus)
+                                    TagRec.Status = CType(ResourceReader.ReadInt(7480), TagRecord.TagStatus)
                                 End If
                             Case 2
                                 ' A tag still not showing the new EPC is written again; a match
                                 ' stops write polling and completes with the stored success
                                 ' status.
-                                If Not (Tag.EPCData = TagRec.NewEPC) Then
-                                    TagRec.TagUpdateStatus = CType(ResourceReader.ReadInt(7484), TagRecord.TagStatus)
-                                    If IsEpcEqualOnBitCount(TagRec.CurrentBinaryEpc, TagRec.NewEPC.AsWords) Then
-                                        TagRec.TagUpdateStatus = CType(ResourceReader.ReadInt(7488), TagRecord.TagStatus)
+                                If Not (Tag.EPCData = TagRec.NewTag) Then
+                                    TagRec.Status = CType(ResourceReader.ReadInt(7484), TagRecord.TagStatus)
+                                    If IsEpcEqualOnBitCount(TagRec.CurrentBinaryEpc, TagRec.NewTag.AsWords) Then
+                                        TagRec.Status = CType(ResourceReader.ReadInt(7488), TagRecord.TagStatus)
                                     Else
-                                        TagRec.TagUpdateStatus = CType(ResourceReader.ReadInt(7492), TagRecord.TagStatus)
+                                        TagRec.Status = CType(ResourceReader.ReadInt(7492), TagRecord.TagStatus)
                                     End If
                                 Else
                                     Call mWriteTagEvent.Reset()
-                                    TagRec.TagUpdateStatus = CType(ResourceReader.ReadInt(7496), TagRecord.TagStatus)
+                                    TagRec.Status = CType(ResourceReader.ReadInt(7496), TagRecord.TagStatus)
                                     TagRec.ErrorCode = CType(ResourceReader.ReadInt(7500), TagRecord.TagError)
                                     mActivationKey = Nothing
                                     Call CompleteTagWrite(TagRec)
@@ -813,7 +832,7 @@ Public Class MXeControl
                     End If
                     ' The record is saved after every pass, including finished ones, so a later
                     ' write start for the same tag sees the status reached here.
-                    mWriteTagMgr.UpdateRecord(TagRec)
+                    mWriteTagMgr(TagRec.Key) = TagRec
                 End If
             End If
             rVal = Result
@@ -878,25 +897,25 @@ Public Class MXeControl
         Dim rVal As Boolean = False
         Dim TR As New TagRecord(TA.EPCData, TA.TagData, mNewTagToWrite)
         If TA.EPCData = mNewTagToWrite Then
-            TR.TagUpdateStatus = CType(ResourceReader.ReadInt(7584), TagRecord.TagStatus) ' Programmed
+            TR.Status = CType(ResourceReader.ReadInt(7584), TagRecord.TagStatus) ' Programmed
         Else
             Dim Valve As VALVE128 = TryCast(TA.EPCData, VALVE128)
             Dim Evxa As EVXA96 = TryCast(TA.EPCData, EVXA96)
             If Valve IsNot Nothing OrElse Evxa IsNot Nothing Then
                 ' valid tag, but maybe not flagged
-                TR.StatusDetail = "VALVE not initialized"
-                TR.TagUpdateStatus = CType(ResourceReader.ReadInt(7592), TagRecord.TagStatus)   'Tag Not Initialized
+                TR.LastError = "VALVE not initialized"
+                TR.Status = CType(ResourceReader.ReadInt(7592), TagRecord.TagStatus)   'Tag Not Initialized
                 rVal = True
             End If
             If rVal = False Then
-                If IsEpcEqualOnBitCount(TR.CurrentBinaryEpc, TR.NewEPC.AsWords) Then
-                    TR.TagUpdateStatus = CType(ResourceReader.ReadInt(7600), TagRecord.TagStatus)  ' EPC match out to serial number, programmed by us, but did not get response
+                If IsEpcEqualOnBitCount(TR.CurrentBinaryEpc, TR.NewTag.AsWords) Then
+                    TR.Status = CType(ResourceReader.ReadInt(7600), TagRecord.TagStatus)  ' EPC match out to serial number, programmed by us, but did not get response
                 Else
-                    TR.TagUpdateStatus = CType(ResourceReader.ReadInt(7604), TagRecord.TagStatus)  ' Different EPC Found
+                    TR.Status = CType(ResourceReader.ReadInt(7604), TagRecord.TagStatus)  ' Different EPC Found
                 End If
             End If
         End If
-        mWriteTagMgr.AddRecord(TR.Key, TR)
+        mWriteTagMgr.Add(TR.Key, TR)
         Return rVal
     End Function
 
@@ -1076,5 +1095,49 @@ Public Class MXeControl
         End Try
         Return rVal
     End Function
+
+#Region "Reader connection"
+    ''' <summary>
+    ''' COM port numbers the options form accepts.
+    ''' </summary>
+    Public Const MinimumPort As Integer = 1
+    Public Const MaximumPort As Integer = 256
+
+    ''' <summary>
+    ''' Connects by the reader's USB serial number, as DetectUSBReader found it.
+    ''' </summary>
+    Public Sub Connect(ReaderSerialNumber As String)
+        Me.SerialNumber = ReaderSerialNumber
+        Call Me.ConnectMoxy()
+    End Sub
+
+    ''' <summary>
+    ''' Starts the reader thread, which connects by SerialNumber or ComPort.
+    ''' </summary>
+    Public Sub ConnectMoxy()
+        If Not Me.IsRunning Then
+            Call Me.Start()
+        End If
+    End Sub
+
+    Public Sub Disconnect()
+        Call Me.Stop(ThreadSleep * 6)
+    End Sub
+
+    ''' <summary>
+    ''' Has the reader thread apply the antenna and power settings before its next wait.
+    ''' </summary>
+    Public Sub CommitSettings()
+        Call Me.mConfigurationChangeEvent.Set()
+    End Sub
+
+    Public Sub SetTimeout(Timeout_ms As Double)
+        Me.mProcessTimeOut_ms = CInt(Timeout_ms)
+    End Sub
+
+    Public Function GetVersion() As String
+        Return If(mMercuryComm Is Nothing OrElse mMercuryComm.ReaderInfo Is Nothing, Nothing, mMercuryComm.ReaderInfo.SoftwareVersion)
+    End Function
+#End Region
 
 End Class

@@ -1,6 +1,6 @@
 Imports System.Data.SQLite
-Imports RenleTro
-Imports RenleTro.Logger
+Imports NorthernApex
+Imports NorthernApex.Logger
 
 ''' <summary>
 ''' Base for classes that share one SQLite connection. mLockObject serializes the non-query and
@@ -139,6 +139,9 @@ Public MustInherit Class SQLiteConnectionManager
 
         Return (Result)
     End Function
+    Public Function GetTableRows(TableName As String) As Integer
+        Return ExecuteCountQuery("select count(*) from " & TableName)
+    End Function
 #End Region
 
 #Region "Convert Methods"   '-----------------------------------------------------------------------------------------------
@@ -227,6 +230,12 @@ Public MustInherit Class SQLiteConnectionManager
 #End Region
 
 #Region "GetValue Methods"   '-----------------------------------------------------------------------------------------------
+    ''' <summary>
+    ''' A database null or Nothing gives NULLValue; any other value is returned as it is.
+    ''' </summary>
+    Public Shared Function Nz(Item As Object, NULLValue As Object) As Object
+        Return If(Item Is Nothing OrElse TypeOf Item Is DBNull, NULLValue, Item)
+    End Function
     Public Shared Function GetStringValue(Item As Object, NULLValue As String, TrimValue As Boolean) As Object
         Dim result As Object
 

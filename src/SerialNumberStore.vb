@@ -1,7 +1,8 @@
 Imports System.Data.SQLite
 Imports System.IO
-Imports RenleTro.Logger
-Imports RenleTro.Utility
+Imports NorthernApex
+Imports NorthernApex.Logger
+Imports NorthernApex.Utility
 
 Public Class SerialNumberStore
 
@@ -63,7 +64,12 @@ Public Class SerialNumberStore
         If (Not _Connection.DatabaseExists(Me._LocalDbPath)) Then _Connection.CreateDatabase(Me._LocalDbPath, Me._RemoteDbPath)
 
         ' Open the database file
-        _Connection.Open(Me._RemoteDbPath)
+        _Connection.OpenDatabase(Me._RemoteDbPath)
+
+        ' The SQL Server half keeps the issued serial numbers in the primary database.
+        Dim sqlConnection As New SqlClient.SqlConnection(ConfigPaths.BuildPrimaryConnectionString())
+        DBManager.TryOpenConnection(sqlConnection)
+        mDBConnection = sqlConnection
 
         If (_Connection.IsOpen) Then
             Me.RecordCount = _Connection.GetRecordCount()
@@ -75,7 +81,7 @@ Public Class SerialNumberStore
     End Sub
 
     Public Sub Close()
-        _Connection.Close()
+        _Connection.CloseDatabase()
     End Sub
 
     Public Sub Update(TagSN As TagSNLog)
@@ -100,7 +106,7 @@ Public Class SerialNumberStore
             ' On a failed insert the database is rebuilt and reopened, and the insert is retried
             ' once. Records stored before the rebuild are gone.
             Logger.Log(LogLevel.Error, "SQLiteCM.Insert{0} failed.", TagSN.SerialNumber.ToString())
-            _Connection.Close()
+            _Connection.CloseDatabase()
             isDone = _Connection.CreateDatabase(Me._LocalDbPath, Me._RemoteDbPath)
             Me.Open()
             isSaved = _Connection.InsertRecord(TagSN)
@@ -119,7 +125,7 @@ Public Class SerialNumberStore
             Me.RecordCount = Me.RecordCount - 1
         Else
             Logger.Log(LogLevel.Error, "Delete failed rowid={0}", rowid)
-            _Connection.Close()
+            _Connection.CloseDatabase()
             ' A failed delete rebuilds the database. Open then resets RecordCount from the new
             ' file.
             _Connection.CreateDatabase(Me._LocalDbPath, Me._RemoteDbPath)
@@ -277,7 +283,7 @@ Public Class SerialNumberStore
 
         Public Function ReadOldestRecord(ByRef TagSN As TagSNLog) As Boolean
             Try
-                Dim reader As SQLiteDataReader = Me.ExecuteReader("")
+                Dim reader As SQLiteDataReader = Me.ExecuteQuery("")
                 If reader IsNot Nothing Then
                     ' Only the first row is used. If there is no row, TagSN is left unchanged and
                     ' False is returned.
@@ -299,7 +305,7 @@ Public Class SerialNumberStore
         Public Function GetRecordByMfrDate(MfrDate As Date, ByRef TagSN As TagSNLog) As Boolean
             Try
                 Dim sql As String = String.Format("", Westwind.Utilities.TimeUtils.ShortDateString(MfrDate.Date, False))
-                Dim reader As SQLiteDataReader = Me.ExecuteReader(sql)
+                Dim reader As SQLiteDataReader = Me.ExecuteQuery(sql)
                 If reader IsNot Nothing Then
                     If reader.Read() Then
                         TagSN = New TagSNLog()

@@ -58,6 +58,8 @@ Public Class TagRecord
         AlreadyVerified
         NotValveTag
         WrongPartNumber
+        NoTagFound
+        WriteFail
     End Enum
 
     Const MIN_IDLE_MS As Integer = 2500
@@ -189,6 +191,27 @@ Public Class TagRecord
                 retVal = writer.AsBytes()
             End If
             Return retVal
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The original tag's EPC as the reader reports it (RFIDTag.EPCString); the write records are
+    ''' kept under it.
+    ''' </summary>
+    Public ReadOnly Property Key As String
+        Get
+            Return mOriginalTag.AsHexString()
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The original tag's EPC bytes, high byte first, which select the tag for a write.
+    ''' </summary>
+    Public ReadOnly Property CurrentBinaryEpc As Byte()
+        Get
+            Dim writer As New ByteWriter
+            writer.Add(mOriginalTag.AsWords())
+            Return writer.AsBytes()
         End Get
     End Property
 
@@ -383,5 +406,12 @@ Public Class TagSNLog
     Public Sub New(MfrDate As DateTime, SerialNumber As UInt16)
         Me.MfrDate = MfrDate
         Me.SerialNumber = SerialNumber
+    End Sub
+
+    ''' <summary>
+    ''' A serial number read from the log stands for today.
+    ''' </summary>
+    Public Sub New(SerialNumber As UInt16)
+        Me.New(DateTime.Today, SerialNumber)
     End Sub
 End Class

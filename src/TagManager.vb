@@ -1,5 +1,5 @@
 Public Class TagManager
-    Protected mFilterValue As RenleTro.Banjo.VALVE128.FilterValues
+    Protected mFilterValue As NorthernApex.Banjo.VALVE128.FilterValues
     Protected mValveNumber As String
     Protected mMfrCode As Byte
     Protected mStationId As Byte
@@ -7,6 +7,22 @@ Public Class TagManager
     Protected mLastSerialNumber As UInt16
     Protected mSNStore As SerialNumberStore
     Protected mTagSN As TagSNLog
+
+    Private Shared mCurrent As TagManager
+
+    ''' <summary>
+    ''' The one tag manager the program uses, created on first use.
+    ''' </summary>
+    Public Shared ReadOnly Property Current As TagManager
+        Get
+            If mCurrent Is Nothing Then
+                mCurrent = New TagManager()
+            End If
+            Return mCurrent
+        End Get
+    End Property
+
+    Public Property MaxImageQueueSize As Byte
 
     Public Sub New()
         mSNStore = New SerialNumberStore(GetConfigFilePath())
@@ -17,7 +33,7 @@ Public Class TagManager
             mTagSN = New TagSNLog(DateTime.Today.Date, &H100)
             mSNStore.StoreNewSN(mTagSN)
         End If
-        mFilterValue = RenleTro.Banjo.VALVE128.FilterValues.SingleBarcode
+        mFilterValue = NorthernApex.Banjo.VALVE128.FilterValues.SingleBarcode
         mValveNumber = ""
         mMfrCode = App.Configuration.MfrCode
         mStationId = App.Configuration.StationId
@@ -52,20 +68,26 @@ Public Class TagManager
             End If
         End Set
     End Property
-    Public Function PeekNextTag() As RenleTro.Banjo.VALVE128
+    ''' <summary>
+    ''' A station id of 0 means none was set.
+    ''' </summary>
+    Protected Function IsValidStationId(value As Byte) As Boolean
+        Return value <> 0
+    End Function
+    Public Function PeekNextTag() As NorthernApex.Banjo.VALVE128
         Return GetNextTagId(False)
     End Function
-    Public Function GetNextTag() As RenleTro.Banjo.VALVE128
+    Public Function GetNextTag() As NorthernApex.Banjo.VALVE128
         Return GetNextTagId(True)
     End Function
 
-    Protected Function GetNextTagId(ByVal Advance As Boolean) As RenleTro.Banjo.VALVE128
+    Protected Function GetNextTagId(ByVal Advance As Boolean) As NorthernApex.Banjo.VALVE128
         Try
             ' Peek and Get build the tag the same way, but only Advance updates state. Repeated
             ' peeks therefore consume no serial number.
             Dim CurMfrDate As DateTime = mLastMfrDate
             Dim CurSerialNumber As UInt16 = mLastSerialNumber
-            Dim NextTag As RenleTro.Banjo.VALVE128 = Build(CurMfrDate, CurSerialNumber)
+            Dim NextTag As NorthernApex.Banjo.VALVE128 = Build(CurMfrDate, CurSerialNumber)
             If (Advance) Then
                 If NextTag IsNot Nothing Then
                     mLastMfrDate = CurMfrDate
@@ -85,7 +107,7 @@ Public Class TagManager
         End Try
     End Function
 
-    Protected Function Build(ByRef CurMfrDateTime As DateTime, ByRef CurSerialNumber As UInt16) As RenleTro.Banjo.VALVE128
+    Protected Function Build(ByRef CurMfrDateTime As DateTime, ByRef CurSerialNumber As UInt16) As NorthernApex.Banjo.VALVE128
         Dim TodayDTS As DateTime = DateTime.Today
         CurMfrDateTime = mLastMfrDate
         CurSerialNumber = mLastSerialNumber
@@ -108,7 +130,7 @@ Public Class TagManager
         End If
         CurSerialNumber += 1
 
-        Return New RenleTro.Banjo.VALVE128(mFilterValue,
+        Return New NorthernApex.Banjo.VALVE128(mFilterValue,
                                      mValveNumber,
                                      mMfrCode,
                                      mStationId,

@@ -16,6 +16,11 @@ Partial Public Class frmMain
 
     Friend WithEvents NorthernApexRFIDLogo225x1331 As NorthernApex.NorthernApexRFIDLogo225x133
 
+    ' Startup flags, all unset until the startup steps set them
+    Private VersionLabelSet As Boolean
+    Private ProgramDirectorySet As Boolean
+    Private CurrentUserPropertySet As Boolean
+
     ' Ready Properties
     Public ReadOnly Property AppReady As Boolean
         Get
@@ -30,7 +35,7 @@ Partial Public Class frmMain
     Public ReadOnly Property RFIDReady As Boolean
         Get
             ' Before the reader control exists, this reports not ready instead of throwing.
-            Return If(_mxeControl Is Nothing, False, _mxeControl.ConnectionOpen)
+            Return If(_mxeControl Is Nothing, False, _mxeControl.IsConnected)
         End Get
     End Property
 
@@ -38,7 +43,7 @@ Partial Public Class frmMain
         Get
             ' Not cached: every read asks DBManager again, so the status can change between two
             ' reads.
-            Return DBManager.IsServiceRunning(ResourceStrings.BanjoDBName)
+            Return DBManager.IsServiceRunning(DBManager.BanjoDB_ServiceName)
         End Get
     End Property
 
@@ -46,7 +51,7 @@ Partial Public Class frmMain
         Get
             ' Same check as the Banjo database, against the GalaxyTrack name; each read queries
             ' again.
-            Return DBManager.IsServiceRunning(ResourceStrings.GalaxyTrackDBName)
+            Return DBManager.IsServiceRunning(DBManager.GalaxyTrackDB_ServiceName)
         End Get
     End Property
 

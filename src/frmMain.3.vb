@@ -1,10 +1,10 @@
 Imports DevExpress.XtraEditors
 
-Imports RenleTro
-Imports RenleTro.RFID.EPCglobal
-Imports RenleTro.RFID.ThingMagic
-Imports RenleTro.RFID.ThingMagic.TagData
-Imports RenleTro.Zebra.BarcodeEngine
+Imports NorthernApex
+Imports NorthernApex.RFID.EPCglobal
+Imports NorthernApex.RFID.ThingMagic
+Imports NorthernApex.RFID.ThingMagic.TagData
+Imports NorthernApex.Zebra.BarcodeEngine
 Imports App.Holders
 
 Partial Public Class frmMain
@@ -16,28 +16,28 @@ Partial Public Class frmMain
         Me.SetDoubleBuffer()
 
         Try
-            Me.lblTitle.Text = String.Format(StringResources.GetString(5882), My.Application.Info.Version.ToString())
+            Me.lblVersion.Text = String.Format(StringResources.GetString(5882), My.Application.Info.Version.ToString())
 
             UpdateStatusLabel()
             UpdateReaderStatus()
             ShowLabelState(Me.lblReaderStatus, StringResources.GetString(3713), ResourceReader.ReadInt(2424) <> 0)
-            ShowLabelState(Me.lblScannerStatus, StringResources.GetString(3692), ResourceReader.ReadInt(2428) <> 0)
+            ShowLabelState(Me.lblBarcodeStatus, StringResources.GetString(3692), ResourceReader.ReadInt(2428) <> 0)
             Me.lblTagData.Text = Nothing
             Me.lblInstructions.Text = StringResources.GetString(5907)
 
-            AddHandler Core.ServiceStateChanged, AddressOf OnServiceStateChanged
+            AddHandler DBManager.DBConnectionStateChange, AddressOf OnServiceStateChanged
 
             'Initialize the Form Validator
-            _formValidator = Core.CreateFormValidator()
+            _formValidator = New NorthernApex.Windows.Forms.FormValidator()
             AddHandler _formValidator.ControlValidated, AddressOf OnControlValidated
             _formValidator.RegisterValidator(Me.btnExportToFile, "", StringResources.GetString(5952), ResourceReader.ReadInt(2432) <> 0)
 
             ' The return value is ignored; _readerName may stay empty, and then the stored
             ' reader name is left unchanged.
-            Core.TryGetReaderName(_readerName)
+            MXeControl.DetectUSBReader(_readerName)
             If Not String.IsNullOrEmpty(_readerName) Then
                 App.Configuration.ReaderName = _readerName
-                App.Configuration.Commit()
+                App.Configuration.Save()
             End If
 
             ' CInt rounds to the nearest integer with ties to even, so a product of 2.5
@@ -59,7 +59,7 @@ Partial Public Class frmMain
     Private Sub OnControlValidated(control As Control, isValid As Boolean)
         ' Ignores which control raised the event and always recomputes from the export
         ' button's registration.
-        Me.btnInitialize.Enabled = _formValidator.IsValid(Me.btnExportToFile)
+        Me.btnWriteTag.Enabled = _formValidator.IsValid(Me.btnExportToFile)
     End Sub
 
 #Region "MxeControl Initialization/RFID Scanning"
@@ -72,7 +72,7 @@ Partial Public Class frmMain
                 End If
                 ' Waits a configured time after disconnecting the previous control before
                 ' taking the one from Core.
-                Threading.Thread.Sleep(ResourceReader.ReadInt(2464))
+                System.Threading.Thread.Sleep(ResourceReader.ReadInt(2464))
                 _mxeControl = Nothing
             End If
 
@@ -86,8 +86,8 @@ Partial Public Class frmMain
             ' the reader stays disconnected until a name is known.
             If Not String.IsNullOrWhiteSpace(_readerName) Then
                 _mxeControl.Connect(_readerName)
-                _mxeControl.SetAntennas(App.Configuration.AntennaSettings)
-                _mxeControl.ActiveAntennas = CType(ResourceReader.ReadInt(2468), Antennas)
+                _mxeControl.Antenna = App.Configuration.AntennaSettings
+                _mxeControl.Antenna = CType(ResourceReader.ReadInt(2468), Antennas)
                 ' Runs after Connect and after both antenna values are set, so all antenna
                 ' changes are committed together.
                 _mxeControl.CommitSettings()
@@ -105,7 +105,7 @@ Partial Public Class frmMain
                 RemoveHandler _mxeControl.ConnectionStatusChanged, AddressOf OnConnectionStatusChanged
                 RemoveHandler _mxeControl.RFIDProcessTimeout, AddressOf OnRfidProcessTimeout
                 RemoveHandler _mxeControl.TagWriteResponse, AddressOf OnTagWriteResponse
-                _mxeControl.Shutdown(ResourceReader.ReadInt(2492))
+                _mxeControl.Stop(ResourceReader.ReadInt(2492))
             End If
             ' If Shutdown throws, this line is skipped and the field keeps the old control.
             _mxeControl = Nothing

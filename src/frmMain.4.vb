@@ -1,6 +1,6 @@
 Imports System.Threading
-Imports RenleTro.Zebra.BarcodeEngine
-Imports RenleTro.Logger
+Imports NorthernApex.Zebra.BarcodeEngine
+Imports NorthernApex.Logger
 Imports Banjo.TagInitializer.ApplicationSettings
 
 Partial Public Class frmMain
@@ -55,18 +55,18 @@ Partial Public Class frmMain
         ' Any service change, including names not listed below, starts polling if the form is
         ' visible and polling is in state 0.
         If Visible Then
-            If TagPolling.CurrentState = 0 Then
-                TagPolling.Begin(ActiveJob)
-                tmrPoll.Start()
+            If _cancellationSource Is Nothing Then
+                StartTagPolling()
+                tmrPolling.Start()
             End If
         End If
 
         ' Service names not listed here update no label.
         Select Case service.ServiceName
-            Case "MessageManagerService"
-                ShowLabelState(lblMessage, service.ServiceName, service.State = ServiceState.RUNNING)
-            Case "UnthreadingService"
-                ShowLabelState(lblUnthread, service.ServiceName, service.State = ServiceState.RUNNING)
+            Case DBManager.GalaxyTrackDB_ServiceName
+                ShowLabelState(lblGalaxyTrackDBStatus, service.ServiceName, service.State = ServiceStatus.ServiceState.Open)
+            Case DBManager.BanjoDB_ServiceName
+                ShowLabelState(lblBanjoDBStatus, service.ServiceName, service.State = ServiceStatus.ServiceState.Open)
         End Select
     End Sub
 
@@ -80,9 +80,9 @@ Partial Public Class frmMain
             Else
                 UpdateStatusLabel()
                 If Visible Then
-                    If TagPolling.CurrentState = 0 Then
-                        TagPolling.Begin(ActiveJob)
-                        tmrPoll.Start()
+                    If _cancellationSource Is Nothing Then
+                        StartTagPolling()
+                        tmrPolling.Start()
                     End If
                 End If
             End If
@@ -106,9 +106,9 @@ Partial Public Class frmMain
         End If
         ' The running process is aborted before the error is shown, then the wait panel is hidden
         ' so the operator can act.
-        _mxeControl.AbortProcess()
-        SetLabelStyle(lblStatus, "Error Writing Tag: Radio Timeout", Color.White, Color.Red)
-        pnlWait.Visible = False
+        _mxeControl.StopWriteTag()
+        SetLabelStyle(lblTagDisplayStatusMsg, "Error Writing Tag: Radio Timeout", Color.White, Color.Red)
+        ProgressPanel1.Visible = False
     End Sub
 
 
@@ -156,14 +156,22 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub ShowDropDownMenu(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ShowDropDownMenu(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnMenu.Click
         ' The menu opens below and to the left of a point 15 pixels right of the button's top-left
         ' corner.
         cmsMenu.Show(btnMenu.PointToScreen(New Point(15, 0)), ToolStripDropDownDirection.BelowLeft)
     End Sub
 
 
-    Private Sub InitializeForm(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnExitClicked(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuExit.Click
+        Close()
+    End Sub
+
+    Private Sub OnPollingTick(ByVal sender As Object, ByVal e As System.EventArgs) Handles tmrPolling.Tick
+        Dim pollingTask As Task = StartTagPolling()
+    End Sub
+
+    Private Sub InitializeForm(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         CenterToScreen()
     End Sub
 

@@ -14,7 +14,7 @@ Partial Public Class frmMain
 
 #Region "Form Events"
 
-    Private Sub ApplyConfiguration(sender As Object, e As EventArgs)
+    Private Sub ApplyConfiguration(sender As Object, e As EventArgs) Handles mnuOptions.Click
         Dim allowed As Boolean = VerifyPassword(App.Configuration.OptionsPassword)
         If allowed Then
             Dim f As New frmOptions(If(allowed, 1, 0) = ResourceReader.ReadInt(2772), _mxeControl)
@@ -45,15 +45,15 @@ Partial Public Class frmMain
 
                 ' An open port is closed if its status check fails or its name differs from the
                 ' configured port. The block below then reopens it under the configured name.
-                If _mxeControl.IsOpen Then
-                    If Not SetPortStatus() OrElse String.Compare(_mxeControl.PortName, App.Configuration.MoxyScreenCOM, ResourceReader.ReadInt(2776) <> 0) <> 0 Then
-                        Dim closed As Boolean = _mxeControl.ClosePort(ResourceReader.ReadInt(2780))
+                If _mxeControl.IsConnected Then
+                    If Not _mxeControl.IsConnected OrElse String.Compare(_mxeControl.ComPort, App.Configuration.MoxyScreenCOM, ResourceReader.ReadInt(2776) <> 0) <> 0 Then
+                        Dim closed As Boolean = _mxeControl.Stop(ResourceReader.ReadInt(2780))
                     End If
                 End If
                 ' This also runs when the port was never open, so every options change retries the
                 ' connection.
-                If Not _mxeControl.IsOpen Then
-                    _mxeControl.PortName = App.Configuration.MoxyScreenCOM
+                If Not _mxeControl.IsConnected Then
+                    _mxeControl.ComPort = App.Configuration.MoxyScreenCOM
                     _mxeControl.ConnectMoxy()
                 End If
 
@@ -70,10 +70,10 @@ Partial Public Class frmMain
                 ' The built connection strings are compared, so a change to any of their parts
                 ' updates the label.
                 If String.Compare(originalSecondaryConnection, ConfigPaths.BuildSecondaryConnectionString(), ResourceReader.ReadInt(2792) <> 0) <> 0 Then
-                    ShowLabelState(lblSecondaryDb, StringResources.GetString(3713), ResourceReader.ReadInt(2796) <> 0)
+                    ShowLabelState(lblBanjoDBStatus, StringResources.GetString(3713), ResourceReader.ReadInt(2796) <> 0)
                 End If
                 If String.Compare(originalPrimaryConnection, ConfigPaths.BuildPrimaryConnectionString(), ResourceReader.ReadInt(2800) <> 0) <> 0 Then
-                    ShowLabelState(lblPrimaryDb, StringResources.GetString(3692), ResourceReader.ReadInt(2804) <> 0)
+                    ShowLabelState(lblGalaxyTrackDBStatus, StringResources.GetString(3692), ResourceReader.ReadInt(2804) <> 0)
                 End If
 
                 StartTagPolling()
@@ -102,30 +102,30 @@ Partial Public Class frmMain
     ''' <summary>
     ''' This returns to the scan tab with focus on the serial box, ready for the next scan.
     ''' </summary>
-    Private Sub ResetDisplay(sender As Object, e As EventArgs)
+    Private Sub ResetDisplay(sender As Object, e As EventArgs) Handles btnResetTag.Click
         lblJobOrder.Text = Nothing
-        lblParent.Text = Nothing
-        lblQty.Text = Nothing
-        lblMessage.Text = Nothing
+        lblPartNumber.Text = Nothing
+        lblQuantity.Text = Nothing
+        lblMessageValue.Text = Nothing
         lblDetail.Text = Nothing
-        txtPassTagList.Text = Nothing
+        lblLastTagIdValue.Text = Nothing
         RefreshScanner()
-        SerialTextBox.Text = Nothing
-        lblReaderError.Text = ""
-        tabMain.SelectedTab = tabScan
-        SerialTextBox.Focus()
+        txtBarcode.Text = Nothing
+        lblBarcodeStatusMessage.Text = ""
+        tabMain.SelectedTab = tabBarcode
+        txtBarcode.Focus()
     End Sub
 
-    Private Sub OnSearchRequested(sender As Object, e As EventArgs)
-        LoadJob(SerialTextBox.Text)
+    Private Sub OnSearchRequested(sender As Object, e As EventArgs) Handles btnLookUp.Click
+        LoadJob(txtBarcode.Text)
     End Sub
 
-    Private Sub RefreshStatus(sender As Object, e As EventArgs)
+    Private Sub RefreshStatus(sender As Object, e As EventArgs) Handles btnWriteTag.Click
         If _mxeControl IsNot Nothing Then
             tmrStatus.Enabled = ResourceReader.ReadInt(2828) <> 0
-            btnStop.Enabled = ResourceReader.ReadInt(2832) <> 0
-            SetLabelStyle(lblStatus, StringResources.GetString(6555), Color.White, Color.Blue)
-            SetValveState(_tagManager.VALVE128)
+            btnStopScan.Enabled = ResourceReader.ReadInt(2832) <> 0
+            SetLabelStyle(lblTagDisplayStatusMsg, StringResources.GetString(6555), Color.White, Color.Blue)
+            SetValveState(_tagManager.PeekNextTag())
         End If
     End Sub
 
@@ -164,26 +164,26 @@ Partial Public Class frmMain
         If code.StartsWith("/$") Then
             code = code.Substring(2)
         End If
-        SerialTextBox.Text = code
-        lblReaderError.Text = Nothing
+        txtBarcode.Text = code
+        lblBarcodeStatusMessage.Text = Nothing
 
-        _currentJob = BanjoJob.GetJobDetails(code)
+        _currentJob = DBManager.LookupBanjoJobByJobNo(code)
         ' On a lookup error the job labels and counts are left as they were.
-        If _currentJob.HasError Then
-            lblReaderError.Text = _currentJob.ErrMsg
+        If _currentJob.IsError Then
+            lblBarcodeStatusMessage.Text = _currentJob.ErrMsg
             Return
         End If
 
         CheckScanner()
         lblJobOrder.Text = _currentJob.JobOrder
-        lblParent.Text = _currentJob.fparent
-        lblQty.Text = CStr(_currentJob.fquantity)
-        tabMain.SelectedTab = tabJob
+        lblPartNumber.Text = _currentJob.fparent
+        lblQuantity.Text = CStr(_currentJob.fquantity)
+        tabMain.SelectedTab = tabDisplayRecord
         UpdateQuantity()
     End Sub
 
     Private Sub UpdateQuantity()
-        _tagManager.JobParent = _currentJob.fparent
+        _tagManager.ValveNumber = _currentJob.fparent
         _tagManager.MaxImageQueueSize = App.Configuration.PrintPageBufferSize
         ' A fractional quantity is truncated, so 12.9 becomes 12.
         _quantity = CInt(Math.Truncate(_currentJob.fquantity))
@@ -192,22 +192,22 @@ Partial Public Class frmMain
         If _quantity >= 1 Then
             _processedCount = 0
             RefreshTagDisplay()
-            _mxeControl.ClearScreen()
+            _mxeControl.ClearWriteTagBuffer()
         End If
     End Sub
 
     Private Sub SetControlsEnabled(ByVal enabled As Boolean)
-        lblMessage.Text = Nothing
-        btnStop.Enabled = ResourceReader.ReadInt(2856) <> 0
+        lblMessageValue.Text = Nothing
+        btnStopScan.Enabled = ResourceReader.ReadInt(2856) <> 0
         If enabled Then
             tmrStatus.Enabled = ResourceReader.ReadInt(2860) <> 0
-            SerialTextBox.Text = Nothing
-            lblReaderError.Text = Nothing
+            txtBarcode.Text = Nothing
+            lblBarcodeStatusMessage.Text = Nothing
         End If
     End Sub
 
     Private Sub SetValveState(ByVal valve As VALVE128)
-        _mxeControl.SetValve(ResourceReader.ReadInt(2864), valve)
+        _mxeControl.StartWriteTag(ResourceReader.ReadInt(2864), valve)
     End Sub
 
 #End Region
@@ -217,29 +217,29 @@ Partial Public Class frmMain
     Private Sub ProcessTagRecord(ByVal record As TagRecord)
 
         ' Only a successful record is saved as an observation and counted toward the job quantity.
-        If TagRecord.IsSuccess(record) Then
-            SaveObservation(CType(TagRecord.GetValve(record), VALVE128), TagRecord.GetEPC(record), TagObservation.ObservationType.Initialized)
+        If record.IsSuccess Then
+            SaveObservation(CType(record.NewTag, VALVE128), record.TIDAsString, TagObservation.ObservationType.Initialize)
             _processedCount += 1
-            Dim nextValve As VALVE128 = _tagManager.NextValve
-            SetLabelStyle(lblStatus, StringResources.GetString(6643), Color.White, Color.Green)
-            txtPassTagList.Text = CStr(TagRecord.GetValve(record))
+            Dim nextValve As VALVE128 = _tagManager.GetNextTag()
+            SetLabelStyle(lblTagDisplayStatusMsg, StringResources.GetString(6643), Color.White, Color.Green)
+            lblLastTagIdValue.Text = CType(record.NewTag, VALVE128).PartRFIDTID
             RefreshTagDisplay()
         Else
-            Select Case TagRecord.GetTagError(record)
+            Select Case record.ErrorCode
                 Case TagRecord.TagError.NoTagFound
-                    Dim skippedValve As VALVE128 = _tagManager.NextValve
+                    Dim skippedValve As VALVE128 = _tagManager.GetNextTag()
                     RefreshTagDisplay()
                 Case TagRecord.TagError.WriteFail
 
             End Select
             ' Every failure, including WriteFail, shows the record's own error message in yellow
             ' on red.
-            SetLabelStyle(lblStatus, TagRecord.GetErrorMsg(record), Color.Yellow, Color.Red)
+            SetLabelStyle(lblTagDisplayStatusMsg, record.LastError, Color.Yellow, Color.Red)
         End If
-        btnStop.Enabled = ResourceReader.ReadInt(2884) <> 0
+        btnStopScan.Enabled = ResourceReader.ReadInt(2884) <> 0
         ' The completion check runs after every record, whether it succeeded or failed.
         If _quantity > ResourceReader.ReadInt(2888) And (_processedCount < _quantity) = (ResourceReader.ReadInt(2892) <> 0) Then
-            SetLabelStyle(lblStatus, StringResources.GetString(6692), Color.White, Color.Green)
+            SetLabelStyle(lblTagDisplayStatusMsg, StringResources.GetString(6692), Color.White, Color.Green)
             SetControlsEnabled(ResourceReader.ReadInt(2896) <> 0)
         End If
 

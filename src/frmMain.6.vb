@@ -16,32 +16,32 @@ Partial Public Class frmMain
         obs.ObservationDate = DateTime.Now()
         obs.ObsType = obsType
         obs.RFIDTID = tagRFID
-        DBManager.SetObjectPropertyDbId(obs, lock)
+        obs.TagId = lock
 
         obs.Antenna = ResourceReader.ReadInt(2900)
 
-        Dim dbr As DBResponse = DBManager.SaveObject(obs)
+        Dim dbr As DBResponse = DBManager.LogTagObservation(obs)
 
-        If Not dbr.IsSuccess Then
-            btnInitializeTag.Enabled = ResourceReader.ReadInt(2904) <> 0
+        If Not dbr.IsError Then
+            btnWriteTag.Enabled = ResourceReader.ReadInt(2904) <> 0
             Return
         End If
 
-        SetLabelStyle(lblMessage, dbr.ErrMsg, Color.White, Color.Red)
+        SetLabelStyle(lblMessageValue, dbr.ErrMsg, Color.White, Color.Red)
 
     End Sub
 
     Private Sub RefreshTagDisplay()
 
-        Dim valveBadgeIDLabel As Label = lblTagId
+        Dim valveBadgeIDLabel As Label = lblNextTagIdValue
         Dim valveBadgeStatusLabel As Label = lblTagStatus
-        Dim valveBadgeLine2Label As Label = lblTagCount
+        Dim valveBadgeLine2Label As Label = lblCountStatus
         Dim resetValveBadgeButton As Button = btnResetTag
 
         Dim isProgrammed As Boolean = ResourceReader.ReadInt(2908) <> 0
 
         Try
-            Dim lock As VALVE128 = _tagManager.SelectedTag
+            Dim lock As VALVE128 = _tagManager.PeekNextTag()
             If lock IsNot Nothing Then
                 Dim inputTID As String = lock.PartRFIDTID
                 valveBadgeIDLabel.Text = inputTID
@@ -87,18 +87,18 @@ Partial Public Class frmMain
         ' Without an MXe control the resource defaults are shown in place of the live state and
         ' version.
         If _mxeControl IsNot Nothing Then
-            isDevConnected = IsDeviceConnected(Me)
+            isDevConnected = _mxeControl.IsConnected
             fwVersion = _mxeControl.GetVersion
         End If
 
-        lblMxeStatus.Text = String.Format(StringResources.GetString(6854), fwVersion)
+        lblReaderStatus.Text = String.Format(StringResources.GetString(6854), fwVersion)
 
         If Not isDevConnected Then
-            lblMxeStatus.ForeColor = Color.White
+            lblReaderStatus.ForeColor = Color.White
         Else
-            lblMxeStatus.ForeColor = Color.Black
+            lblReaderStatus.ForeColor = Color.Black
         End If
-        lblMxeStatus.BackColor = If(isDevConnected, Color.LimeGreen, Color.Red)
+        lblReaderStatus.BackColor = If(isDevConnected, Color.LimeGreen, Color.Red)
 
     End Sub
 
@@ -125,9 +125,9 @@ Partial Public Class frmMain
         End If
 
         Dim statusText As String = String.Format(StringResources.GetString(6921), If(isOnline, StringResources.GetString(6963), StringResources.GetString(6946)))
-        lblScannerStatus.Text = statusText
-        lblScannerStatus.ForeColor = If(isOnline, Color.Black, Color.White)
-        lblScannerStatus.BackColor = If(isOnline, Color.LimeGreen, Color.Red)
+        lblBarcodeStatus.Text = statusText
+        lblBarcodeStatus.ForeColor = If(isOnline, Color.Black, Color.White)
+        lblBarcodeStatus.BackColor = If(isOnline, Color.LimeGreen, Color.Red)
 
     End Sub
 
@@ -153,17 +153,18 @@ Partial Public Class frmMain
 
     End Function
 
-    Private Sub OnResetClicked(sender As Object, e As EventArgs)
-        btnInitializeTag.Enabled = ResourceReader.ReadInt(2956) <> 0
-        SetLabelStyle(lblMessage, "", Color.Black, Color.Transparent)
+    Private Sub OnResetClicked(sender As Object, e As EventArgs) Handles btnStopScan.Click
+        _mxeControl.StopWriteTag()
+        btnWriteTag.Enabled = ResourceReader.ReadInt(2956) <> 0
+        SetLabelStyle(lblMessageValue, "", Color.Black, Color.Transparent)
         ' The scan tab is cleared and focused again only once the quantity is reached; before that
         ' the current view stays.
         If _processedCount >= _quantity Then
-            txtScan.Text = ""
+            txtBarcode.Text = ""
             RefreshScanner()
-            lblScanResult.Text = ""
-            tabMain.SelectedTab = tabScan
-            txtScan.Focus()
+            lblBarcodeStatusMessage.Text = ""
+            tabMain.SelectedTab = tabBarcode
+            txtBarcode.Focus()
         End If
 
     End Sub

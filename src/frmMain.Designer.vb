@@ -48,6 +48,44 @@ Partial Class frmMain
         Me.toolStripStatusLabel2 = New System.Windows.Forms.ToolStripStatusLabel()
         Me.toolTip1 = New System.Windows.Forms.ToolTip(Me._components)
         Me.tableLayoutPanel1 = New System.Windows.Forms.TableLayoutPanel()
+        Me.userControl1 = New NorthernApex.NorthernApexRFIDLogo225x133()
+        Me.tabBarcode = New DevExpress.XtraTab.XtraTabPage()
+        Me.tabDisplayRecord = New DevExpress.XtraTab.XtraTabPage()
+        Me.txtBarcode = New System.Windows.Forms.TextBox()
+        Me.btnLookUp = New System.Windows.Forms.Button()
+        Me.lblBarcodeStatusMessage = New System.Windows.Forms.Label()
+        Me.lblInstructions = New System.Windows.Forms.Label()
+        Me.lblJobOrder = New System.Windows.Forms.Label()
+        Me.lblPartNumber = New System.Windows.Forms.Label()
+        Me.lblQuantity = New System.Windows.Forms.Label()
+        Me.lblNextTagIdValue = New System.Windows.Forms.Label()
+        Me.lblLastTagIdValue = New System.Windows.Forms.Label()
+        Me.lblCountStatus = New System.Windows.Forms.Label()
+        Me.lblTagStatus = New System.Windows.Forms.Label()
+        Me.lblTagData = New System.Windows.Forms.Label()
+        Me.lblTagDisplayStatusMsg = New System.Windows.Forms.Label()
+        Me.lblMessageValue = New System.Windows.Forms.Label()
+        Me.lblDetail = New System.Windows.Forms.Label()
+        Me.btnWriteTag = New System.Windows.Forms.Button()
+        Me.btnStopScan = New System.Windows.Forms.Button()
+        Me.btnResetTag = New System.Windows.Forms.Button()
+        Me.btnExportToFile = New System.Windows.Forms.Button()
+        Me.ProgressPanel1 = New DevExpress.XtraWaitForm.ProgressPanel()
+        Me.lblVersion = New System.Windows.Forms.Label()
+        Me.lblReaderStatus = New System.Windows.Forms.Label()
+        Me.lblBarcodeStatus = New System.Windows.Forms.Label()
+        Me.lblGalaxyTrackDBStatus = New System.Windows.Forms.Label()
+        Me.lblBanjoDBStatus = New System.Windows.Forms.Label()
+        Me.btnMenu = New System.Windows.Forms.Button()
+        Me.cmsMenu = New System.Windows.Forms.ContextMenuStrip(Me._components)
+        Me.mnuOptions = New System.Windows.Forms.ToolStripMenuItem()
+        Me.mnuExit = New System.Windows.Forms.ToolStripMenuItem()
+        Me.tmrPolling = New System.Windows.Forms.Timer(Me._components)
+        Me.tmrStatus = New System.Windows.Forms.Timer(Me._components)
+        Me.tabBarcode.Controls.AddRange(New System.Windows.Forms.Control() {Me.lblInstructions, Me.txtBarcode, Me.btnLookUp, Me.lblBarcodeStatusMessage})
+        Me.tabDisplayRecord.Controls.AddRange(New System.Windows.Forms.Control() {Me.lblJobOrder, Me.lblPartNumber, Me.lblQuantity, Me.lblNextTagIdValue, Me.lblLastTagIdValue, Me.lblCountStatus, Me.lblTagStatus, Me.lblTagData, Me.lblTagDisplayStatusMsg, Me.lblMessageValue, Me.lblDetail, Me.btnWriteTag, Me.btnStopScan, Me.btnResetTag, Me.btnExportToFile, Me.ProgressPanel1})
+        Me.cmsMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuOptions, Me.mnuExit})
+        Me.AcceptButton = Me.btnLookUp
         CType(Me.picLogo, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.tabMain, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.tabMain.SuspendLayout()
@@ -81,6 +119,7 @@ Partial Class frmMain
         Me.tabMain.Size = New System.Drawing.Size(ResourceReader.ReadInt(748), ResourceReader.ReadInt(752))
         Me.tabMain.TabIndex = ResourceReader.ReadInt(756)
         Me.tabMain.TabPages.AddRange(New DevExpress.XtraTab.XtraTabPage() {Me.xtraTabPage1, Me.xtraTabPage2, Me.xtraTabPage3, Me.xtraTabPage4})
+        Me.tabMain.TabPages.AddRange(New DevExpress.XtraTab.XtraTabPage() {Me.tabBarcode, Me.tabDisplayRecord})
         '
         'xtraTabPage1
         '
@@ -522,6 +561,7 @@ Partial Class frmMain
         Me.Controls.Add(Me.tableLayoutPanel1)
         Me.Controls.Add(Me.tabMain)
         Me.Controls.Add(Me.picLogo)
+        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.lblVersion, Me.lblReaderStatus, Me.lblBarcodeStatus, Me.lblGalaxyTrackDBStatus, Me.lblBanjoDBStatus, Me.btnMenu})
         Me.Font = New System.Drawing.Font(StringResources.GetString(4040), ResourceReader.ReadFloat(2340), CType(ResourceReader.ReadInt(2344), System.Drawing.FontStyle), CType(ResourceReader.ReadInt(2348), System.Drawing.GraphicsUnit), CByte(ResourceReader.ReadInt(2352)))
         Me.Icon = CType(resources.GetObject(StringResources.GetString(3940)), System.Drawing.Icon)
         Me.MinimumSize = New System.Drawing.Size(ResourceReader.ReadInt(2356), ResourceReader.ReadInt(2360))
@@ -543,4 +583,49 @@ Partial Class frmMain
         Me.PerformLayout()
 
     End Sub
+    Friend WithEvents picLogo As System.Windows.Forms.PictureBox
+    Friend WithEvents tabMain As DevExpress.XtraTab.XtraTabControl
+    Friend WithEvents xtraTabPage1 As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents xtraTabPage2 As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents xtraTabPage3 As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents xtraTabPage4 As DevExpress.XtraTab.XtraTabPage
+    Friend WithEvents labelControl1 As DevExpress.XtraEditors.LabelControl
+    Friend WithEvents button1 As System.Windows.Forms.Button
+    Friend WithEvents button2 As System.Windows.Forms.Button
+    Friend WithEvents button3 As System.Windows.Forms.Button
+    Friend WithEvents button4 As System.Windows.Forms.Button
+    Friend WithEvents textBox1 As System.Windows.Forms.TextBox
+    Friend WithEvents label4 As System.Windows.Forms.Label
+    Friend WithEvents label5 As System.Windows.Forms.Label
+    Friend WithEvents label7 As System.Windows.Forms.Label
+    Friend WithEvents label8 As System.Windows.Forms.Label
+    Friend WithEvents label9 As System.Windows.Forms.Label
+    Friend WithEvents label10 As System.Windows.Forms.Label
+    Friend WithEvents label11 As System.Windows.Forms.Label
+    Friend WithEvents label12 As System.Windows.Forms.Label
+    Friend WithEvents label13 As System.Windows.Forms.Label
+    Friend WithEvents label14 As System.Windows.Forms.Label
+    Friend WithEvents label15 As System.Windows.Forms.Label
+    Friend WithEvents label16 As System.Windows.Forms.Label
+    Friend WithEvents label17 As System.Windows.Forms.Label
+    Friend WithEvents label18 As System.Windows.Forms.Label
+    Friend WithEvents label19 As System.Windows.Forms.Label
+    Friend WithEvents label20 As System.Windows.Forms.Label
+    Friend WithEvents label21 As System.Windows.Forms.Label
+    Friend WithEvents label22 As System.Windows.Forms.Label
+    Friend WithEvents statusStrip1 As System.Windows.Forms.StatusStrip
+    Friend WithEvents toolStripStatusLabel1 As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents toolStripProgressBar1 As System.Windows.Forms.ToolStripProgressBar
+    Friend WithEvents toolStripStatusLabel2 As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents toolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents timer1 As System.Windows.Forms.Timer
+    Friend WithEvents userControl1 As System.Windows.Forms.UserControl
+    Friend WithEvents lblInstructions As System.Windows.Forms.Label
+    Friend WithEvents lblTagStatus As System.Windows.Forms.Label
+    Friend WithEvents lblTagData As System.Windows.Forms.Label
+    Friend WithEvents lblDetail As System.Windows.Forms.Label
+    Friend WithEvents btnResetTag As System.Windows.Forms.Button
+    Friend WithEvents btnExportToFile As System.Windows.Forms.Button
+    Friend WithEvents tmrPolling As System.Windows.Forms.Timer
+    Friend WithEvents tmrStatus As System.Windows.Forms.Timer
 End Class

@@ -1,18 +1,18 @@
-Imports RenleTro
-Imports RenleTro.Windows
-Imports RenleTro.Windows.Forms
-Imports RenleTro.Zebra.BarcodeEngine
-Imports RenleTro.RFID
-Imports RenleTro.RFID.BleroReader
-Imports RenleTro.RFID.EPCglobal
+Imports NorthernApex
+Imports NorthernApex.Windows
+Imports NorthernApex.Windows.Forms
+Imports NorthernApex.Zebra.BarcodeEngine
+Imports NorthernApex.RFID
+Imports NorthernApex.RFID.BleroReader
+Imports NorthernApex.RFID.EPCglobal
 Imports System.Threading
 Imports DevExpress.XtraEditors
-Imports RenleTro.RFID.CaenRFidReader
-Imports RenleTro.RFID.ThingMagic
-Imports RenleTro.Banjo
-Imports RenleTro.Banjo.Data
-Imports RenleTro.Banjo.Data.BanjoData
-Imports RenleTro.Banjo.Manager.BanjoManager
+Imports NorthernApex.RFID.CaenRFidReader
+Imports NorthernApex.RFID.ThingMagic
+Imports NorthernApex.Banjo
+Imports NorthernApex.Banjo.Data
+Imports NorthernApex.Banjo.Data.BanjoData
+Imports NorthernApex.Banjo.Manager.BanjoManager
 Imports App.Holders
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
@@ -45,7 +45,6 @@ Partial Public Class frmMain
     Friend WithEvents tmrFlashCount As System.Windows.Forms.Timer
     Friend WithEvents btnWriteTag As Button
     Friend WithEvents Label1 As Label
-    Friend WithEvents RenleTroRFIDLogo225x1331 As RenleTro.RenleTroRFIDLogo225x133
     Friend WithEvents tabStartup As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents ProgressPanel1 As DevExpress.XtraWaitForm.ProgressPanel
     Friend WithEvents lblLogOnStatusMessage As Label
@@ -85,12 +84,12 @@ Partial Public Class frmMain
     ''' </summary>
     Private _formValidator As FormValidator
 
-    Private _barcodeEngine As RenleTro.Zebra.BarcodeEngine.BarcodeEngine
-    Private _activeScanner As RenleTro.Zebra.BarcodeEngine.scanner = Nothing
+    Private _barcodeEngine As NorthernApex.Zebra.BarcodeEngine.BarcodeEngine
+    Private _activeScanner As NorthernApex.Zebra.BarcodeEngine.scanner = Nothing
     Private _currentJob As BanjoJob = Nothing
     Private _mxeControl As MXeControl = New MXeControl
     Private _readerName As String = String.Empty
-    Private _controlState As MXeControl.CtrlState = MXeControl.CtrlState.Normal
+    Private _controlState As MXeControl.CtrlState = MXeControl.CtrlState.Idle
     Private _tagManager As TagManager
     Private _quantity As Integer
     Private _processedCount As Integer

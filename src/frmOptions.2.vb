@@ -1,8 +1,8 @@
-Imports RenleTro.Banjo
-Imports RenleTro.FTDI
-Imports RenleTro.Utilities.Core
-Imports RenleTro.Utilities.Form
-Imports RenleTro.Windows.Forms
+Imports NorthernApex.Banjo
+Imports NorthernApex.FTDI
+Imports NorthernApex.Utilities.Core
+Imports NorthernApex.Utilities.Form
+Imports NorthernApex.Windows.Forms
 
 Partial Public Class frmOptions
     Inherits System.Windows.Forms.Form
@@ -19,7 +19,7 @@ Partial Public Class frmOptions
         '
         For Each ctrl As Control In GroupBox5.Controls
             ' Each control in GroupBox5 is enabled only if _isInitializing is True at this point.
-            RenleTro.Windows.Forms.FormUtilities.SetContainerAndChildControlEnabled(ctrl, _isInitializing = True)
+            NorthernApex.Windows.Forms.FormUtilities.SetContainerAndChildControlEnabled(ctrl, _isInitializing = True)
         Next
         _currentTab = Nothing
         '
@@ -31,7 +31,7 @@ Partial Public Class frmOptions
         '   Add known FTDI device serial numbers so the
         '   fixed values can be used
         '
-        cbFTDISerialNumber.Items.Clear()
+        cboRG950SerialNumber.Items.Clear()
         Dim deviceInfoList As List(Of FTDI.DeviceInfo) = Nothing
         ' The list stays Nothing unless ListDevices returns True, so the loop runs only after a
         ' successful call.
@@ -42,14 +42,14 @@ Partial Public Class frmOptions
                     ' Items.Add returns the new item's index, so each FT232R device found becomes
                     ' the selection; with several devices the last one listed stays selected, and
                     ' with none the list stays empty.
-                    cbFTDISerialNumber.SelectedIndex = cbFTDISerialNumber.Items.Add(info.SerialNumber)
+                    cboRG950SerialNumber.SelectedIndex = cboRG950SerialNumber.Items.Add(info.SerialNumber)
                 End If
             Next
         End If
         '
         '   Form validation
         '
-        _formValidator = New RenleTro.Windows.Forms.FormValidator()
+        _formValidator = New NorthernApex.Windows.Forms.FormValidator()
         ' The handler is attached before InitializeBindings runs.
         AddHandler _formValidator.MovingFocusToControl, AddressOf mValidator_MovingFocusToControl
         '

@@ -6,15 +6,15 @@ Partial Public Class frmOptions
     Private Sub CheckConfigurationOnLoad(sender As Object, e As EventArgs)
         ' The password is only changed when the typed current password matches the stored one;
         ' whether case is ignored comes from a resource flag, which counts as true when nonzero.
-        If String.Compare(App.Configuration.Password, txtCurrentPassword.Text, ResourceReader.ReadInt(6408) <> 0) = 0 Then
-            If String.Compare(txtNewPassword.Text, txtConfirmPassword.Text, ResourceReader.ReadInt(6412) <> 0) = 0 Then
-                App.Configuration.Password = txtNewPassword.Text
-                Dim Saved As Boolean = App.Configuration.Write()
+        If String.Compare(App.Configuration.OptionsPassword, txtCurrentPassword.Text, ResourceReader.ReadInt(6408) <> 0) = 0 Then
+            If String.Compare(txtNewPassword1.Text, txtNewPassword2.Text, ResourceReader.ReadInt(6412) <> 0) = 0 Then
+                App.Configuration.OptionsPassword = txtNewPassword1.Text
+                Dim Saved As Boolean = App.Configuration.Save()
                 ' The fields are cleared after the write, so another change needs the current
                 ' password typed again.
                 txtCurrentPassword.Text = Nothing
-                txtNewPassword.Text = Nothing
-                txtConfirmPassword.Text = Nothing
+                txtNewPassword1.Text = Nothing
+                txtNewPassword2.Text = Nothing
             Else
                 Dim R As DialogResult = MessageBox.Show(Messages.HardwareChanged_Body, Messages.HardwareChanged_Title, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2, CType(ResourceReader.ReadInt(6428), MessageBoxOptions))
             End If
@@ -70,6 +70,25 @@ Partial Public Class frmOptions
         _formValidator.RegisterControl(txtDatabase, App.Configuration.DatabasePath)
         _formValidator.RegisterControl(txtAltDatabase, App.Configuration.AltDatabasePath)
         chkLengthPrefix.Checked = (If(App.Configuration.EthernetLengthPrefix, 1, 0) = ResourceReader.ReadInt(6580))
+
+        txtReadPower.Text = App.Configuration.ReaderReadPower.ToString()
+        txtWritePower.Text = App.Configuration.ReaderWritePower.ToString()
+        txtReaderTimeout.Text = App.Configuration.ReaderTimeout.ToString()
+        numReaderRetries.Value = App.Configuration.ReaderRetries
+        txtReaderPort.Text = App.Configuration.ReaderPort.ToString()
+
+        _formValidator.RegisterControl(txtGalaxyTrackSQLDataSource, App.Configuration.PrimaryServer)
+        _formValidator.RegisterControl(txtGalaxyTrackSqlInitialCatalog, App.Configuration.PrimaryDatabase)
+        txtGalaxyTrackSQLUser.Text = App.Configuration.PrimaryUserName
+        txtGalaxyTrackSQLPassword.Text = App.Configuration.PrimaryPassword
+        ' The inverse of how SaveSettings reads the check box; checking it registers the login fields.
+        cbGalaxyTrackUseSQLLogin.Checked = (If(App.Configuration.PrimaryIntegratedSecurity, 1, 0) = ResourceReader.ReadInt(6836))
+
+        _formValidator.RegisterControl(txtBanjoSqlDataSource, App.Configuration.SecondaryServer)
+        _formValidator.RegisterControl(txtBanjoSqlInitialCatalog, App.Configuration.SecondaryDatabase)
+        txtBanjoSqlUser.Text = App.Configuration.SecondaryUserName
+        txtBanjoSqlPassword.Text = App.Configuration.SecondaryPassword
+        cbBanjoUseSqlLogin.Checked = (If(App.Configuration.SecondaryIntegratedSecurity, 1, 0) = ResourceReader.ReadInt(6840))
 
         'Preserve current database connections
         _cachedFirstValue = ConfigPaths.BuildPrimaryConnectionString()

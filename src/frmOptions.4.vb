@@ -1,8 +1,8 @@
 Imports System.Data.SQLite
 Imports DevExpress.XtraEditors
-Imports RenleTro
-Imports RenleTro.Banjo
-Imports RenleTro.Banjo.Data
+Imports NorthernApex
+Imports NorthernApex.Banjo
+Imports NorthernApex.Banjo.Data
 
 Partial Public Class frmOptions
     Inherits Form
@@ -53,39 +53,39 @@ Partial Public Class frmOptions
         Else
 
             ' Primary server
-            If Not Me._formValidator.isValid(Me.txtPrimaryServer) Then
+            If Not Me._formValidator.isValid(Me.txtGalaxyTrackSQLDataSource) Then
                 ' Success only if the user wants to continue anyway
                 If MessageBox.Show(strings.options__primaryServerMissing, strings.options__confirmSettings, MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then
-                    ' The server and database checks call ResetButtons(btnSave) before returning
+                    ' The server and database checks call ResetButtons(btnOK) before returning
                     ' False. The four checks above do not.
-                    Me.ResetButtons(Me.btnSave)
-                    Me.txtPrimaryServer.Focus()
+                    Me.ResetButtons(Me.btnOK)
+                    Me.txtGalaxyTrackSQLDataSource.Focus()
                     Return False
                 End If
             End If
 
-            If Not Me._formValidator.isValid(Me.txtPrimaryDatabase) Then
+            If Not Me._formValidator.isValid(Me.txtGalaxyTrackSqlInitialCatalog) Then
                 ' Success only if the user wants to continue anyway
                 If MessageBox.Show(strings.options__primaryDatabaseMissing, strings.options__confirmSettings, MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then
-                    Me.ResetButtons(Me.btnSave)
-                    Me.txtPrimaryDatabase.Focus()
+                    Me.ResetButtons(Me.btnOK)
+                    Me.txtGalaxyTrackSqlInitialCatalog.Focus()
                     Return False
                 End If
             End If
 
             ' User and password are checked only when credentials are enabled. A missing one
             ' blocks with an OK-only error, unlike the server and database warnings.
-            If Me.chkPrimaryUseCredentials.Checked Then
-                If Not Me._formValidator.isValid(Me.txtPrimaryUser) Then
+            If Me.cbGalaxyTrackUseSQLLogin.Checked Then
+                If Not Me._formValidator.isValid(Me.txtGalaxyTrackSQLUser) Then
                     Dim result = MessageBox.Show(strings.options__primaryUserMissing, strings.options__invalidSetting, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                    Me.ResetButtons(Me.btnSave)
-                    Me.txtPrimaryUser.Focus()
+                    Me.ResetButtons(Me.btnOK)
+                    Me.txtGalaxyTrackSQLUser.Focus()
                     Return False
                 End If
-                If Not Me._formValidator.isValid(Me.txtPrimaryPassword) Then
+                If Not Me._formValidator.isValid(Me.txtGalaxyTrackSQLPassword) Then
                     MessageBox.Show(strings.options__primaryPasswordMissing, strings.options__invalidSetting, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                    Me.ResetButtons(Me.btnSave)
-                    Me.txtPrimaryPassword.Focus()
+                    Me.ResetButtons(Me.btnOK)
+                    Me.txtGalaxyTrackSQLPassword.Focus()
                     Return False
                 End If
             End If
@@ -95,41 +95,41 @@ Partial Public Class frmOptions
                 ' Declining a changed primary connection stops before any secondary check runs.
                 ' AndAlso shows the prompt only when the built string differs, so an unchanged
                 ' connection never asks.
-                Me.ResetButtons(Me.btnSave)
-                Me.txtPrimaryServer.Focus()
+                Me.ResetButtons(Me.btnOK)
+                Me.txtGalaxyTrackSQLDataSource.Focus()
                 Return False
             Else
 
                 ' Secondary server
-                If Not Me._formValidator.isValid(Me.txtSecondaryServer) Then
+                If Not Me._formValidator.isValid(Me.txtBanjoSqlDataSource) Then
                     ' Success only if the user wants to continue anyway
                     If MessageBox.Show(strings.options__secondaryServerMissing, strings.options__confirmSettings, MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then
-                        Me.ResetButtons(Me.btnSave)
-                        Me.txtSecondaryServer.Focus()
+                        Me.ResetButtons(Me.btnOK)
+                        Me.txtBanjoSqlDataSource.Focus()
                         Return False
                     End If
                 End If
 
-                If Not Me._formValidator.isValid(Me.txtSecondaryDatabase) Then
+                If Not Me._formValidator.isValid(Me.txtBanjoSqlInitialCatalog) Then
                     ' Success only if the user wants to continue anyway
                     If MessageBox.Show(strings.options__secondaryDatabaseMissing, strings.options__confirmSettings, MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then
-                        Me.ResetButtons(Me.btnSave)
-                        Me.txtSecondaryDatabase.Focus()
+                        Me.ResetButtons(Me.btnOK)
+                        Me.txtBanjoSqlInitialCatalog.Focus()
                         Return False
                     End If
                 End If
 
-                If Me.chkSecondaryUseCredentials.Checked Then
-                    If Not Me._formValidator.isValid(Me.txtSecondaryUser) Then
+                If Me.cbBanjoUseSqlLogin.Checked Then
+                    If Not Me._formValidator.isValid(Me.txtBanjoSqlUser) Then
                         Dim result = MessageBox.Show(strings.options__secondaryUserMissing, strings.options__invalidSetting, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                        Me.ResetButtons(Me.btnSave)
-                        Me.txtSecondaryUser.Focus()
+                        Me.ResetButtons(Me.btnOK)
+                        Me.txtBanjoSqlUser.Focus()
                         Return False
                     End If
-                    If Not Me._formValidator.isValid(Me.txtSecondaryPassword) Then
+                    If Not Me._formValidator.isValid(Me.txtBanjoSqlPassword) Then
                         MessageBox.Show(strings.options__secondaryPasswordMissing, strings.options__invalidSetting, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                        Me.ResetButtons(Me.btnSave)
-                        Me.txtSecondaryPassword.Focus()
+                        Me.ResetButtons(Me.btnOK)
+                        Me.txtBanjoSqlPassword.Focus()
                         Return False
                     End If
                 End If
@@ -139,8 +139,8 @@ Partial Public Class frmOptions
                     ' The comparison is case-sensitive, so a change only in letter case still asks
                     ' for confirmation.
                     If MessageBox.Show(strings.options__secondaryConnectionChanged, strings.options__confirmSettings, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly) <> DialogResult.Yes Then
-                        Me.ResetButtons(Me.btnSave)
-                        Me.txtSecondaryServer.Focus()
+                        Me.ResetButtons(Me.btnOK)
+                        Me.txtBanjoSqlDataSource.Focus()
                         Return False
                     End If
                 End If

@@ -1,8 +1,8 @@
 Imports System.Data.SqlClient
 Imports App.Holders
-Imports RenleTro
-Imports RenleTro.Banjo
-Imports RenleTro.Windows.Forms
+Imports NorthernApex
+Imports NorthernApex.Banjo
+Imports NorthernApex.Windows.Forms
 
 Partial Public Class frmOptions
     Inherits System.Windows.Forms.Form
@@ -21,29 +21,29 @@ Partial Public Class frmOptions
         App.Configuration.ReaderPort = CInt(txtReaderPort.Text)
 
         'Ticket Cleaner Connection Info
-        App.Configuration.BackToken_TicketCleanerIP = txtCleanerIP.Text
-        App.Configuration.BackToken_TicketCleanerDB = txtCleanerDatabase.Text
-        App.Configuration.BackToken_TicketCleanerTrusted = (If(chkCleanerTrusted.Checked, 1, 0) = ResourceReader.ReadInt(6836))
+        App.Configuration.PrimaryServer = txtGalaxyTrackSQLDataSource.Text
+        App.Configuration.PrimaryDatabase = txtGalaxyTrackSqlInitialCatalog.Text
+        App.Configuration.PrimaryIntegratedSecurity = (If(cbGalaxyTrackUseSQLLogin.Checked, 1, 0) = ResourceReader.ReadInt(6836))
         ' A trusted profile stores empty credentials, so old user and password text is not kept
         ' with it.
-        If App.Configuration.BackToken_TicketCleanerTrusted Then
-            App.Configuration.BackToken_TicketCleanerUser = ""
-            App.Configuration.BackToken_TicketCleanerPass = ""
+        If App.Configuration.PrimaryIntegratedSecurity Then
+            App.Configuration.PrimaryUserName = ""
+            App.Configuration.PrimaryPassword = ""
         Else
-            App.Configuration.BackToken_TicketCleanerUser = txtCleanerUser.Text
-            App.Configuration.BackToken_TicketCleanerPass = txtCleanerPass.Text
+            App.Configuration.PrimaryUserName = txtGalaxyTrackSQLUser.Text
+            App.Configuration.PrimaryPassword = txtGalaxyTrackSQLPassword.Text
         End If
 
         'Custom DB Connection Info
-        App.Configuration.BackToken_CustomDBIP = txtCustomIP.Text
-        App.Configuration.BackToken_CustomDBName = txtCustomDatabase.Text
-        App.Configuration.BackToken_CustomDBTrusted = (If(chkCustomTrusted.Checked, 1, 0) = ResourceReader.ReadInt(6840))
-        If App.Configuration.BackToken_CustomDBTrusted Then
-            App.Configuration.BackToken_CustomDBUser = ""
-            App.Configuration.BackToken_CustomDBPass = ""
+        App.Configuration.SecondaryServer = txtBanjoSqlDataSource.Text
+        App.Configuration.SecondaryDatabase = txtBanjoSqlInitialCatalog.Text
+        App.Configuration.SecondaryIntegratedSecurity = (If(cbBanjoUseSqlLogin.Checked, 1, 0) = ResourceReader.ReadInt(6840))
+        If App.Configuration.SecondaryIntegratedSecurity Then
+            App.Configuration.SecondaryUserName = ""
+            App.Configuration.SecondaryPassword = ""
         Else
-            App.Configuration.BackToken_CustomDBUser = txtCustomUser.Text
-            App.Configuration.BackToken_CustomDBPass = txtCustomPass.Text
+            App.Configuration.SecondaryUserName = txtBanjoSqlUser.Text
+            App.Configuration.SecondaryPassword = txtBanjoSqlPassword.Text
         End If
 
         Dim saved As Boolean = App.Configuration.Save()
@@ -54,7 +54,7 @@ Partial Public Class frmOptions
 
             ' The page name is a prefix plus the button name from a fixed offset. If no page has
             ' that name, tp is Nothing and nothing changes.
-            Dim tp As TabPage = TryCast(FindControlByName(pages, StringResources.GetString(12825) & btn.Name.Substring(ResourceReader.ReadInt(6844))), TabPage)
+            Dim tp As TabPage = TryCast(FindControlByName(tbcPanels, StringResources.GetString(12825) & btn.Name.Substring(ResourceReader.ReadInt(6844))), TabPage)
 
             SelectTab(tp, btn)
         End If
@@ -66,18 +66,18 @@ Partial Public Class frmOptions
         If Not onTP Is Nothing Then
             ' Selecting the current page again leaves the tab and the title as they are.
             If onTP IsNot _currentTab Then
-                pages.SelectedTab = onTP
+                tbcPanels.SelectedTab = onTP
                 _currentTab = onTP
                 ' Without a button, it is looked up from the page name so the title can still use
                 ' its text.
                 If btn Is Nothing Then
-                    btn = FindButton(tableLayout, GetTabName(onTP))
+                    btn = FindButton(tlpMenu, GetTabName(onTP))
                 End If
 
                 If Not btn Is Nothing Then
-                    lblTitle.Text = btn.Text & StringResources.GetString(12832)
+                    lblOptionName.Text = btn.Text & StringResources.GetString(12832)
                 Else
-                    lblTitle.Text = StringResources.GetString(12849)
+                    lblOptionName.Text = StringResources.GetString(12849)
                 End If
 
 
@@ -127,9 +127,9 @@ Partial Public Class frmOptions
     End Sub
     Private Sub ResetButtons(ByVal selected As Button)
 
-        ' Every control in tableLayout is cast to Button here, so the panel must hold only
+        ' Every control in tlpMenu is cast to Button here, so the panel must hold only
         ' buttons.
-        For Each b As Button In tableLayout.Controls
+        For Each b As Button In tlpMenu.Controls
             b.BackColor = SystemColors.Control
         Next
         ' Colours are reset even when the sender is not a Button, but then no page changes.
@@ -145,36 +145,36 @@ Partial Public Class frmOptions
     End Function
 
     Private Sub OnSourceToggled(ByVal sender As Object, ByVal e As EventArgs)
-        grpCleanerLogin.Enabled = chkCleanerTrusted.Checked
+        pnlGalaxyTrackSQLLogin.Enabled = cbGalaxyTrackUseSQLLogin.Checked
         ' The login fields are validated only while their group is enabled. Unchecking removes
         ' them from validation.
-        If chkCleanerTrusted.Checked Then
-            _formValidator.AddControl(txtCleanerUser, App.Configuration.BackToken_TicketCleanerUser)
-            _formValidator.AddControl(txtCleanerPass, App.Configuration.BackToken_TicketCleanerPass)
+        If cbGalaxyTrackUseSQLLogin.Checked Then
+            _formValidator.AddControl(txtGalaxyTrackSQLUser, App.Configuration.PrimaryUserName)
+            _formValidator.AddControl(txtGalaxyTrackSQLPassword, App.Configuration.PrimaryPassword)
         Else
-            _formValidator.RemoveControl(txtCleanerUser)
-            _formValidator.RemoveControl(txtCleanerPass)
+            _formValidator.RemoveControl(txtGalaxyTrackSQLUser)
+            _formValidator.RemoveControl(txtGalaxyTrackSQLPassword)
         End If
     End Sub
 
     Private Sub OnTargetToggled(ByVal sender As Object, ByVal e As EventArgs)
-        grpCustomLogin.Enabled = chkCustomTrusted.Checked
-        If chkCustomTrusted.Checked Then
-            _formValidator.AddControl(txtCustomUser, App.Configuration.BackToken_CustomDBUser)
-            _formValidator.AddControl(txtCustomPass, App.Configuration.BackToken_CustomDBPass)
+        pnlBanjoSqlLogin.Enabled = cbBanjoUseSqlLogin.Checked
+        If cbBanjoUseSqlLogin.Checked Then
+            _formValidator.AddControl(txtBanjoSqlUser, App.Configuration.SecondaryUserName)
+            _formValidator.AddControl(txtBanjoSqlPassword, App.Configuration.SecondaryPassword)
         Else
-            _formValidator.RemoveControl(txtCustomUser)
-            _formValidator.RemoveControl(txtCustomPass)
+            _formValidator.RemoveControl(txtBanjoSqlUser)
+            _formValidator.RemoveControl(txtBanjoSqlPassword)
         End If
     End Sub
 
 
     Private Function BuildPrimaryConnectionString() As String
-        Return BuildConnectionString(txtCleanerIP.Text, txtCleanerDatabase.Text, If(chkCleanerTrusted.Checked, 1, 0) = ResourceReader.ReadInt(6860), txtCleanerUser.Text, txtCleanerPass.Text)
+        Return BuildConnectionString(txtGalaxyTrackSQLDataSource.Text, txtGalaxyTrackSqlInitialCatalog.Text, If(cbGalaxyTrackUseSQLLogin.Checked, 1, 0) = ResourceReader.ReadInt(6860), txtGalaxyTrackSQLUser.Text, txtGalaxyTrackSQLPassword.Text)
     End Function
 
     Private Function BuildSecondaryConnectionString() As String
-        Return BuildConnectionString(txtCustomIP.Text, txtCustomDatabase.Text, If(chkCustomTrusted.Checked, 1, 0) = ResourceReader.ReadInt(6864), txtCustomUser.Text, txtCustomPass.Text)
+        Return BuildConnectionString(txtBanjoSqlDataSource.Text, txtBanjoSqlInitialCatalog.Text, If(cbBanjoUseSqlLogin.Checked, 1, 0) = ResourceReader.ReadInt(6864), txtBanjoSqlUser.Text, txtBanjoSqlPassword.Text)
     End Function
     Private Function BuildConnectionString(ByVal server As String, ByVal database As String, ByVal trusted As Boolean, ByVal user As String, ByVal password As String) As String
         Dim builder As New SqlConnectionStringBuilder()
@@ -198,13 +198,13 @@ Partial Public Class frmOptions
     Private Sub OnSecondaryValidated(ByVal sender As Object, ByVal e As EventArgs)
         ' The cached string changes only after a successful test, so a failed test keeps the last
         ' profile that connected.
-        If TestConnection(BuildSecondaryConnectionString()) Then
+        If DBManager.TestConnection(BuildSecondaryConnectionString()) Then
             _cachedSecondValue = BuildSecondaryConnectionString()
         End If
     End Sub
 
     Private Sub OnPrimaryValidated(ByVal sender As Object, ByVal e As EventArgs)
-        If TestConnection(BuildPrimaryConnectionString()) Then
+        If DBManager.TestConnection(BuildPrimaryConnectionString()) Then
             _cachedFirstValue = BuildPrimaryConnectionString()
         End If
     End Sub

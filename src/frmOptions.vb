@@ -1,4 +1,3 @@
-Imports NorthernApex
 Imports Westwind.Utilities
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
@@ -84,10 +83,36 @@ Partial Public Class frmOptions
         ' the caller's reader.
         _mxeControl = M5eCtrl
 
-        ' Subscribing makes the reader control hold a reference to this form. Its APIEResult and
-        ' OmniViserRead events reach this instance for as long as these handlers stay attached.
-        AddHandler M5eCtrl.APIEResult, AddressOf APIEResult
-        AddHandler M5eCtrl.OmniViserRead, AddressOf OmniViserRead
+        ' Subscribing makes the reader control hold a reference to this form. Its ReaderInformationChange
+        ' and RFIDTagsRead events reach this instance for as long as these handlers stay attached.
+        AddHandler M5eCtrl.ReaderInformationChange, AddressOf APIEResult
+        AddHandler M5eCtrl.RFIDTagsRead, AddressOf OmniViserRead
+    End Sub
+
+#End Region
+
+#Region "Reader Events"
+
+    ''' <summary>
+    ''' Raised on the reader thread; shows the reader's serial number.
+    ''' </summary>
+    Private Sub APIEResult(sender As MXeControl, ReaderInfo As NorthernApex.RFID.ThingMagic.ReaderInformation, ReaderSerialNumber As String)
+        If InvokeRequired Then
+            BeginInvoke(New MXeControl.ReaderInformationChangeDelegate(AddressOf APIEResult), sender, ReaderInfo, ReaderSerialNumber)
+            Return
+        End If
+        lblRG900Info.Text = ReaderSerialNumber
+    End Sub
+
+    ''' <summary>
+    ''' Raised on the reader thread; shows how many tags were read.
+    ''' </summary>
+    Private Sub OmniViserRead(sender As MXeControl, TagList As List(Of MXeControl.TagActivity))
+        If InvokeRequired Then
+            BeginInvoke(New MXeControl.RFIDTagsReadDelegate(AddressOf OmniViserRead), sender, TagList)
+            Return
+        End If
+        lblRG900Status.Text = TagList.Count.ToString()
     End Sub
 
 #End Region
