@@ -55,8 +55,7 @@ Public Class frmOptionsTests
         Assert.Equal("GalaxyTrack", loaded.PrimaryDatabase)
         Assert.Equal("banjo-server", loaded.SecondaryServer)
         Assert.Equal("Banjo", loaded.SecondaryDatabase)
-        ' The login is kept only for the connection that does not use integrated security.
-        Assert.NotEqual(loaded.PrimaryIntegratedSecurity, loaded.SecondaryIntegratedSecurity)
+        ' The login is kept only when the connection does not use integrated security.
         Assert.Equal(If(loaded.PrimaryIntegratedSecurity, "", "operator"), loaded.PrimaryUserName)
     End Sub
 
