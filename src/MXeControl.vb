@@ -1100,8 +1100,8 @@ Public Class MXeControl
     ''' <summary>
     ''' COM port numbers the options form accepts.
     ''' </summary>
-    Public Const MinimumPort As Integer = 1
-    Public Const MaximumPort As Integer = 256
+    Public ReadOnly Property MinimumPort As Integer = 1
+    Public ReadOnly Property MaximumPort As Integer = 256
 
     ''' <summary>
     ''' Connects by the reader's USB serial number, as DetectUSBReader found it.

@@ -27,6 +27,21 @@ Public Class MXeControlTests
         Return reader
     End Function
 
+    ''' <summary>
+    ''' Starts writing NewValve and returns the record the write ends with.
+    ''' </summary>
+    Private Shared Function WriteAndWait(reader As MXeControl) As TagRecord
+        Dim response As TagRecord = Nothing
+        Dim done As New ManualResetEventSlim()
+        AddHandler reader.TagWriteResponse, Sub(sender, rec)
+                                                response = rec
+                                                done.Set()
+                                            End Sub
+        reader.StartWriteTag(10000, NewValve)
+        Assert.True(done.Wait(5000))
+        Return response
+    End Function
+
     <Fact>
     Public Sub PollingRaisesTheTagsInTheField()
         Dim reader As MXeControl = StartReader(Blank)
@@ -51,14 +66,7 @@ Public Class MXeControlTests
     Public Sub WritingGivesTheOneTagInTheFieldTheNewId()
         Dim reader As MXeControl = StartReader(Blank)
         Try
-            Dim response As TagRecord = Nothing
-            Dim done As New ManualResetEventSlim()
-            AddHandler reader.TagWriteResponse, Sub(sender, rec)
-                                                    response = rec
-                                                    done.Set()
-                                                End Sub
-            reader.StartWriteTag(10000, NewValve)
-            Assert.True(done.Wait(5000))
+            Dim response As TagRecord = WriteAndWait(reader)
             Assert.Equal(NewValve, MercuryComm.Field.Single().EPCData)
             Assert.Equal(Blank, response.OriginalTag)
             Assert.Equal(NewValve, response.NewTag)
@@ -72,14 +80,7 @@ Public Class MXeControlTests
         Dim other As New EPCEncoding(New UInt16() {&H3000, 9, 9, 9, 9, 9})
         Dim reader As MXeControl = StartReader(Blank, other)
         Try
-            Dim response As TagRecord = Nothing
-            Dim done As New ManualResetEventSlim()
-            AddHandler reader.TagWriteResponse, Sub(sender, rec)
-                                                    response = rec
-                                                    done.Set()
-                                                End Sub
-            reader.StartWriteTag(10000, NewValve)
-            Assert.True(done.Wait(5000))
+            Dim response As TagRecord = WriteAndWait(reader)
             Assert.Null(response.OriginalTag)
             Assert.EndsWith("2", response.LastError)
             Assert.Equal(Blank, MercuryComm.Field(0).EPCData)

@@ -160,12 +160,6 @@ Namespace NorthernApex.RFID.ThingMagic
         Private mErrorCode As Integer
         Private ReadOnly mBuffer As New List(Of C1G2.RFIDTag)
         Private mRegion As RegionCodes = RegionCodes.NA
-        Private mReadPower As UInt16
-        Private mWritePower As UInt16
-        Private mTxAntenna As Antennas = Antennas.Antenna1
-        Private mRxAntenna As Antennas = Antennas.Antenna1
-        Private ReadOnly mConfig As New Dictionary(Of ReaderConfigCode, Byte)
-        Private ReadOnly mProtocolSettings As New Dictionary(Of String, Byte)
         Private ReadOnly mInfo As New ReaderInformation(&H1000000UI, "stand-in")
 
         ''' <summary>
@@ -304,44 +298,33 @@ Namespace NorthernApex.RFID.ThingMagic
 
         Public Function ConfigSet(code As ReaderConfigCode, value As Byte) As Boolean
             SyncLock mLock
-                If Not CheckConnected() Then Return False
-                mConfig(code) = value
-                Return True
+                Return CheckConnected()
             End SyncLock
         End Function
 
         ''' <summary>Read power in hundredths of a dBm.</summary>
         Public Function ReadTxPowerSet(power As UInt16) As Boolean
             SyncLock mLock
-                If Not CheckConnected() Then Return False
-                mReadPower = power
-                Return True
+                Return CheckConnected()
             End SyncLock
         End Function
 
         ''' <summary>Write power in hundredths of a dBm.</summary>
         Public Function WriteTxPowerSet(power As UInt16) As Boolean
             SyncLock mLock
-                If Not CheckConnected() Then Return False
-                mWritePower = power
-                Return True
+                Return CheckConnected()
             End SyncLock
         End Function
 
         Public Function AntennaConfigSet(txAntenna As Antennas, rxAntenna As Antennas) As Boolean
             SyncLock mLock
-                If Not CheckConnected() Then Return False
-                mTxAntenna = txAntenna
-                mRxAntenna = rxAntenna
-                Return True
+                Return CheckConnected()
             End SyncLock
         End Function
 
         Public Function ProtocolSet(protocol As ProtocolValue, parameter As Byte, [option] As Byte, value As Byte) As Boolean
             SyncLock mLock
-                If Not CheckConnected() Then Return False
-                mProtocolSettings(String.Format("{0}/{1}/{2}", protocol, parameter, [option])) = value
-                Return True
+                Return CheckConnected()
             End SyncLock
         End Function
 
