@@ -57,4 +57,17 @@ Public Class DBManagerTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub OnlyCodesAboveSuccessAreLookupErrors()
+        Dim job As New BanjoJob(ErrorCode.OrderDoesNotExist, "Job J1 does not exist.")
+        Assert.True(job.IsError)
+        Dim copy As New BanjoJob(job)
+        Assert.False(copy.IsError)
+        Assert.Equal("", copy.ErrMsg)
+        job.ClearError()
+        Assert.False(job.IsError)
+        Assert.False(New BanjoJob("J1", "BV-200", 12).IsError)
+        Assert.Equal("2Dortatec.DB.NoResponse(late)", New DBResponse(ErrorCode.NoResponse, "late").ToString())
+    End Sub
+
 End Class
