@@ -188,7 +188,7 @@ Public Class MXeControl
 
     ''' <summary>
     ''' Creates the command queue, the events and the process timeout timer; the reader thread starts
-    ''' on Connect or ConnectMoxy.
+    ''' on Connect or ConnectMoxy, by the serial number or port in the settings unless set otherwise.
     ''' </summary>
     Public Sub New()
         mCommandQueue = New Utility.BlockingQueue(Of CtrlEvent)
@@ -203,6 +203,9 @@ Public Class MXeControl
         mWriteTagMgr = New WriteTagManager
         mWakeupInterval = DEFAULT_WAKEUP_INTERVAL_MS
         mIsIdle = True
+        ' The reader is found again by the serial number or port stored in the settings.
+        mSerialNumber = App.Configuration.ReaderName
+        mComPort = App.Configuration.MoxyScreenCOM
     End Sub
 
     Public Overrides ReadOnly Property Name As String
