@@ -9,13 +9,13 @@ Partial Class frmMain
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmMain))
         Me.picLogo = New System.Windows.Forms.PictureBox()
         Me.tabMain = New DevExpress.XtraTab.XtraTabControl()
-        Me.button1 = New System.Windows.Forms.Button()
+        Me.btnLookUp = New System.Windows.Forms.Button()
         Me.labelControl1 = New DevExpress.XtraEditors.LabelControl()
         Me.label1 = New System.Windows.Forms.Label()
         Me.button2 = New System.Windows.Forms.Button()
         Me.label2 = New System.Windows.Forms.Label()
         Me.xtraTabPage1 = New DevExpress.XtraTab.XtraTabPage()
-        Me.textBox1 = New System.Windows.Forms.TextBox()
+        Me.txtBarcode = New System.Windows.Forms.TextBox()
         Me.label3 = New System.Windows.Forms.Label()
         Me.button3 = New System.Windows.Forms.Button()
         Me.label4 = New System.Windows.Forms.Label()
@@ -31,10 +31,10 @@ Partial Class frmMain
         Me.label14 = New System.Windows.Forms.Label()
         Me.label15 = New System.Windows.Forms.Label()
         Me.label16 = New System.Windows.Forms.Label()
-        Me.xtraTabPage2 = New DevExpress.XtraTab.XtraTabPage()
+        Me.tabBarcode = New DevExpress.XtraTab.XtraTabPage()
         Me.label17 = New System.Windows.Forms.Label()
-        Me.xtraTabPage3 = New DevExpress.XtraTab.XtraTabPage()
-        Me.button4 = New System.Windows.Forms.Button()
+        Me.tabDisplayRecord = New DevExpress.XtraTab.XtraTabPage()
+        Me.btnMenu = New System.Windows.Forms.Button()
         Me.statusStrip1 = New System.Windows.Forms.StatusStrip()
         Me.label18 = New System.Windows.Forms.Label()
         Me.label19 = New System.Windows.Forms.Label()
@@ -49,10 +49,6 @@ Partial Class frmMain
         Me.toolTip1 = New System.Windows.Forms.ToolTip(Me._components)
         Me.tableLayoutPanel1 = New System.Windows.Forms.TableLayoutPanel()
         Me.userControl1 = New NorthernApex.NorthernApexRFIDLogo225x133()
-        Me.tabBarcode = New DevExpress.XtraTab.XtraTabPage()
-        Me.tabDisplayRecord = New DevExpress.XtraTab.XtraTabPage()
-        Me.txtBarcode = New System.Windows.Forms.TextBox()
-        Me.btnLookUp = New System.Windows.Forms.Button()
         Me.lblBarcodeStatusMessage = New System.Windows.Forms.Label()
         Me.lblInstructions = New System.Windows.Forms.Label()
         Me.lblJobOrder = New System.Windows.Forms.Label()
@@ -76,13 +72,12 @@ Partial Class frmMain
         Me.lblBarcodeStatus = New System.Windows.Forms.Label()
         Me.lblGalaxyTrackDBStatus = New System.Windows.Forms.Label()
         Me.lblBanjoDBStatus = New System.Windows.Forms.Label()
-        Me.btnMenu = New System.Windows.Forms.Button()
         Me.cmsMenu = New System.Windows.Forms.ContextMenuStrip(Me._components)
         Me.mnuOptions = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuExit = New System.Windows.Forms.ToolStripMenuItem()
         Me.tmrPolling = New System.Windows.Forms.Timer(Me._components)
         Me.tmrStatus = New System.Windows.Forms.Timer(Me._components)
-        Me.tabBarcode.Controls.AddRange(New System.Windows.Forms.Control() {Me.lblInstructions, Me.txtBarcode, Me.btnLookUp, Me.lblBarcodeStatusMessage})
+        Me.tabBarcode.Controls.AddRange(New System.Windows.Forms.Control() {Me.lblInstructions, Me.lblBarcodeStatusMessage})
         Me.tabDisplayRecord.Controls.AddRange(New System.Windows.Forms.Control() {Me.lblJobOrder, Me.lblPartNumber, Me.lblQuantity, Me.lblNextTagIdValue, Me.lblLastTagIdValue, Me.lblCountStatus, Me.lblTagStatus, Me.lblTagData, Me.lblTagDisplayStatusMsg, Me.lblMessageValue, Me.lblDetail, Me.btnWriteTag, Me.btnStopScan, Me.btnResetTag, Me.btnExportToFile, Me.ProgressPanel1})
         Me.cmsMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.mnuOptions, Me.mnuExit})
         Me.AcceptButton = Me.btnLookUp
@@ -90,8 +85,8 @@ Partial Class frmMain
         CType(Me.tabMain, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.tabMain.SuspendLayout()
         Me.xtraTabPage1.SuspendLayout()
-        Me.xtraTabPage2.SuspendLayout()
-        Me.xtraTabPage3.SuspendLayout()
+        Me.tabBarcode.SuspendLayout()
+        Me.tabDisplayRecord.SuspendLayout()
         Me.tableLayoutPanel1.SuspendLayout()
         Me.statusStrip1.SuspendLayout()
         Me.SuspendLayout()
@@ -118,8 +113,7 @@ Partial Class frmMain
         Me.tabMain.SelectedTabPage = Me.xtraTabPage1
         Me.tabMain.Size = New System.Drawing.Size(ResourceReader.ReadInt(748), ResourceReader.ReadInt(752))
         Me.tabMain.TabIndex = ResourceReader.ReadInt(756)
-        Me.tabMain.TabPages.AddRange(New DevExpress.XtraTab.XtraTabPage() {Me.xtraTabPage1, Me.xtraTabPage2, Me.xtraTabPage3, Me.xtraTabPage4})
-        Me.tabMain.TabPages.AddRange(New DevExpress.XtraTab.XtraTabPage() {Me.tabBarcode, Me.tabDisplayRecord})
+        Me.tabMain.TabPages.AddRange(New DevExpress.XtraTab.XtraTabPage() {Me.xtraTabPage1, Me.tabBarcode, Me.tabDisplayRecord, Me.xtraTabPage4})
         '
         'xtraTabPage1
         '
@@ -163,15 +157,15 @@ Partial Class frmMain
         Me.label1.Text = StringResources.GetString(4203)
         Me.label1.TextAlign = CType(ResourceReader.ReadInt(940), System.Drawing.ContentAlignment)
         '
-        'xtraTabPage2
+        'tabBarcode
         '
-        Me.xtraTabPage2.Controls.Add(Me.label2)
-        Me.xtraTabPage2.Controls.Add(Me.button1)
-        Me.xtraTabPage2.Controls.Add(Me.textBox1)
-        Me.xtraTabPage2.Controls.Add(Me.label3)
-        Me.xtraTabPage2.Name = StringResources.GetString(4242)
-        Me.xtraTabPage2.Size = New System.Drawing.Size(ResourceReader.ReadInt(944), ResourceReader.ReadInt(948))
-        Me.xtraTabPage2.Text = StringResources.GetString(4263)
+        Me.tabBarcode.Controls.Add(Me.label2)
+        Me.tabBarcode.Controls.Add(Me.btnLookUp)
+        Me.tabBarcode.Controls.Add(Me.txtBarcode)
+        Me.tabBarcode.Controls.Add(Me.label3)
+        Me.tabBarcode.Name = StringResources.GetString(4242)
+        Me.tabBarcode.Size = New System.Drawing.Size(ResourceReader.ReadInt(944), ResourceReader.ReadInt(948))
+        Me.tabBarcode.Text = StringResources.GetString(4263)
         '
         'label2
         '
@@ -184,30 +178,30 @@ Partial Class frmMain
         Me.label2.Text = StringResources.GetString(4203)
         Me.label2.TextAlign = CType(ResourceReader.ReadInt(992), System.Drawing.ContentAlignment)
         '
-        'button1
+        'btnLookUp
         '
-        Me.button1.Anchor = CType(ResourceReader.ReadInt(996), System.Windows.Forms.AnchorStyles)
-        Me.button1.Enabled = ResourceReader.ReadInt(1000) <> 0
-        Me.button1.Font = New System.Drawing.Font(StringResources.GetString(3730), ResourceReader.ReadFloat(1004), CType(ResourceReader.ReadInt(1008), System.Drawing.FontStyle), CType(ResourceReader.ReadInt(1012), System.Drawing.GraphicsUnit), CByte(ResourceReader.ReadInt(1016)))
-        Me.button1.Location = New System.Drawing.Point(ResourceReader.ReadInt(1020), ResourceReader.ReadInt(1024))
-        Me.button1.Name = StringResources.GetString(4333)
-        Me.button1.Size = New System.Drawing.Size(ResourceReader.ReadInt(1028), ResourceReader.ReadInt(1032))
-        Me.button1.TabIndex = ResourceReader.ReadInt(1036)
-        Me.button1.Tag = StringResources.GetString(4352)
-        Me.button1.Text = StringResources.GetString(4375)
-        Me.button1.UseVisualStyleBackColor = ResourceReader.ReadInt(1040) <> 0
+        Me.btnLookUp.Anchor = CType(ResourceReader.ReadInt(996), System.Windows.Forms.AnchorStyles)
+        Me.btnLookUp.Enabled = ResourceReader.ReadInt(1000) <> 0
+        Me.btnLookUp.Font = New System.Drawing.Font(StringResources.GetString(3730), ResourceReader.ReadFloat(1004), CType(ResourceReader.ReadInt(1008), System.Drawing.FontStyle), CType(ResourceReader.ReadInt(1012), System.Drawing.GraphicsUnit), CByte(ResourceReader.ReadInt(1016)))
+        Me.btnLookUp.Location = New System.Drawing.Point(ResourceReader.ReadInt(1020), ResourceReader.ReadInt(1024))
+        Me.btnLookUp.Name = StringResources.GetString(4333)
+        Me.btnLookUp.Size = New System.Drawing.Size(ResourceReader.ReadInt(1028), ResourceReader.ReadInt(1032))
+        Me.btnLookUp.TabIndex = ResourceReader.ReadInt(1036)
+        Me.btnLookUp.Tag = StringResources.GetString(4352)
+        Me.btnLookUp.Text = StringResources.GetString(4375)
+        Me.btnLookUp.UseVisualStyleBackColor = ResourceReader.ReadInt(1040) <> 0
         '
-        'textBox1
+        'txtBarcode
         '
-        Me.textBox1.Anchor = CType(ResourceReader.ReadInt(1044), System.Windows.Forms.AnchorStyles)
-        Me.textBox1.CharacterCasing = CType(ResourceReader.ReadInt(1048), System.Windows.Forms.CharacterCasing)
-        Me.textBox1.Font = New System.Drawing.Font(StringResources.GetString(3730), ResourceReader.ReadFloat(1052), CType(ResourceReader.ReadInt(1056), System.Drawing.FontStyle), CType(ResourceReader.ReadInt(1060), System.Drawing.GraphicsUnit), CByte(ResourceReader.ReadInt(1064)))
-        Me.textBox1.Location = New System.Drawing.Point(ResourceReader.ReadInt(1068), ResourceReader.ReadInt(1072))
-        Me.textBox1.Name = StringResources.GetString(4390)
-        Me.textBox1.Size = New System.Drawing.Size(ResourceReader.ReadInt(1076), ResourceReader.ReadInt(1080))
-        Me.textBox1.TabIndex = ResourceReader.ReadInt(1084)
-        Me.textBox1.Text = StringResources.GetString(4411)
-        Me.textBox1.TextAlign = CType(ResourceReader.ReadInt(1088), System.Windows.Forms.HorizontalAlignment)
+        Me.txtBarcode.Anchor = CType(ResourceReader.ReadInt(1044), System.Windows.Forms.AnchorStyles)
+        Me.txtBarcode.CharacterCasing = CType(ResourceReader.ReadInt(1048), System.Windows.Forms.CharacterCasing)
+        Me.txtBarcode.Font = New System.Drawing.Font(StringResources.GetString(3730), ResourceReader.ReadFloat(1052), CType(ResourceReader.ReadInt(1056), System.Drawing.FontStyle), CType(ResourceReader.ReadInt(1060), System.Drawing.GraphicsUnit), CByte(ResourceReader.ReadInt(1064)))
+        Me.txtBarcode.Location = New System.Drawing.Point(ResourceReader.ReadInt(1068), ResourceReader.ReadInt(1072))
+        Me.txtBarcode.Name = StringResources.GetString(4390)
+        Me.txtBarcode.Size = New System.Drawing.Size(ResourceReader.ReadInt(1076), ResourceReader.ReadInt(1080))
+        Me.txtBarcode.TabIndex = ResourceReader.ReadInt(1084)
+        Me.txtBarcode.Text = StringResources.GetString(4411)
+        Me.txtBarcode.TextAlign = CType(ResourceReader.ReadInt(1088), System.Windows.Forms.HorizontalAlignment)
         '
         'label3
         '
@@ -221,27 +215,27 @@ Partial Class frmMain
         Me.label3.Text = StringResources.GetString(4470)
         Me.label3.TextAlign = CType(ResourceReader.ReadInt(1132), System.Drawing.ContentAlignment)
         '
-        'xtraTabPage3
+        'tabDisplayRecord
         '
-        Me.xtraTabPage3.Controls.Add(Me.label4)
-        Me.xtraTabPage3.Controls.Add(Me.label5)
-        Me.xtraTabPage3.Controls.Add(Me.label6)
-        Me.xtraTabPage3.Controls.Add(Me.label7)
-        Me.xtraTabPage3.Controls.Add(Me.label8)
-        Me.xtraTabPage3.Controls.Add(Me.label9)
-        Me.xtraTabPage3.Controls.Add(Me.label10)
-        Me.xtraTabPage3.Controls.Add(Me.label11)
-        Me.xtraTabPage3.Controls.Add(Me.label12)
-        Me.xtraTabPage3.Controls.Add(Me.label13)
-        Me.xtraTabPage3.Controls.Add(Me.label14)
-        Me.xtraTabPage3.Controls.Add(Me.label15)
-        Me.xtraTabPage3.Controls.Add(Me.label16)
-        Me.xtraTabPage3.Controls.Add(Me.button2)
-        Me.xtraTabPage3.Controls.Add(Me.label17)
-        Me.xtraTabPage3.Controls.Add(Me.button3)
-        Me.xtraTabPage3.Name = StringResources.GetString(4521)
-        Me.xtraTabPage3.Size = New System.Drawing.Size(ResourceReader.ReadInt(1136), ResourceReader.ReadInt(1140))
-        Me.xtraTabPage3.Text = StringResources.GetString(4554)
+        Me.tabDisplayRecord.Controls.Add(Me.label4)
+        Me.tabDisplayRecord.Controls.Add(Me.label5)
+        Me.tabDisplayRecord.Controls.Add(Me.label6)
+        Me.tabDisplayRecord.Controls.Add(Me.label7)
+        Me.tabDisplayRecord.Controls.Add(Me.label8)
+        Me.tabDisplayRecord.Controls.Add(Me.label9)
+        Me.tabDisplayRecord.Controls.Add(Me.label10)
+        Me.tabDisplayRecord.Controls.Add(Me.label11)
+        Me.tabDisplayRecord.Controls.Add(Me.label12)
+        Me.tabDisplayRecord.Controls.Add(Me.label13)
+        Me.tabDisplayRecord.Controls.Add(Me.label14)
+        Me.tabDisplayRecord.Controls.Add(Me.label15)
+        Me.tabDisplayRecord.Controls.Add(Me.label16)
+        Me.tabDisplayRecord.Controls.Add(Me.button2)
+        Me.tabDisplayRecord.Controls.Add(Me.label17)
+        Me.tabDisplayRecord.Controls.Add(Me.button3)
+        Me.tabDisplayRecord.Name = StringResources.GetString(4521)
+        Me.tabDisplayRecord.Size = New System.Drawing.Size(ResourceReader.ReadInt(1136), ResourceReader.ReadInt(1140))
+        Me.tabDisplayRecord.Text = StringResources.GetString(4554)
         '
         'label4
         '
@@ -501,22 +495,22 @@ Partial Class frmMain
         Me.label22.TabIndex = ResourceReader.ReadInt(2156)
         Me.label22.Text = StringResources.GetString(5601)
         '
-        'button4
+        'btnMenu
         '
-        Me.button4.Anchor = CType(ResourceReader.ReadInt(2160), System.Windows.Forms.AnchorStyles)
-        Me.button4.BackColor = System.Drawing.Color.Transparent
-        Me.button4.Font = New System.Drawing.Font(StringResources.GetString(3730), ResourceReader.ReadFloat(2164), CType(ResourceReader.ReadInt(2168), System.Drawing.FontStyle), CType(ResourceReader.ReadInt(2172), System.Drawing.GraphicsUnit), CByte(ResourceReader.ReadInt(2176)))
-        Me.button4.Image = Global.Banjo.TagInitializer.My.Resources.Resources.PowerButtonRed_32
-        Me.button4.ImageAlign = CType(ResourceReader.ReadInt(2180), System.Drawing.ContentAlignment)
-        Me.button4.Location = New System.Drawing.Point(ResourceReader.ReadInt(2184), ResourceReader.ReadInt(2188))
-        Me.button4.Name = StringResources.GetString(5624)
-        Me.button4.Padding = New System.Windows.Forms.Padding(ResourceReader.ReadInt(2192), ResourceReader.ReadInt(2196), ResourceReader.ReadInt(2200), ResourceReader.ReadInt(2204))
-        Me.button4.Size = New System.Drawing.Size(ResourceReader.ReadInt(2208), ResourceReader.ReadInt(2212))
-        Me.button4.TabIndex = ResourceReader.ReadInt(2216)
-        Me.button4.Text = StringResources.GetString(5639)
-        Me.button4.TextAlign = CType(ResourceReader.ReadInt(2220), System.Drawing.ContentAlignment)
-        Me.button4.TextImageRelation = CType(ResourceReader.ReadInt(2224), System.Windows.Forms.TextImageRelation)
-        Me.button4.UseVisualStyleBackColor = ResourceReader.ReadInt(2228) <> 0
+        Me.btnMenu.Anchor = CType(ResourceReader.ReadInt(2160), System.Windows.Forms.AnchorStyles)
+        Me.btnMenu.BackColor = System.Drawing.Color.Transparent
+        Me.btnMenu.Font = New System.Drawing.Font(StringResources.GetString(3730), ResourceReader.ReadFloat(2164), CType(ResourceReader.ReadInt(2168), System.Drawing.FontStyle), CType(ResourceReader.ReadInt(2172), System.Drawing.GraphicsUnit), CByte(ResourceReader.ReadInt(2176)))
+        Me.btnMenu.Image = Global.Banjo.TagInitializer.My.Resources.Resources.PowerButtonRed_32
+        Me.btnMenu.ImageAlign = CType(ResourceReader.ReadInt(2180), System.Drawing.ContentAlignment)
+        Me.btnMenu.Location = New System.Drawing.Point(ResourceReader.ReadInt(2184), ResourceReader.ReadInt(2188))
+        Me.btnMenu.Name = StringResources.GetString(5624)
+        Me.btnMenu.Padding = New System.Windows.Forms.Padding(ResourceReader.ReadInt(2192), ResourceReader.ReadInt(2196), ResourceReader.ReadInt(2200), ResourceReader.ReadInt(2204))
+        Me.btnMenu.Size = New System.Drawing.Size(ResourceReader.ReadInt(2208), ResourceReader.ReadInt(2212))
+        Me.btnMenu.TabIndex = ResourceReader.ReadInt(2216)
+        Me.btnMenu.Text = StringResources.GetString(5639)
+        Me.btnMenu.TextAlign = CType(ResourceReader.ReadInt(2220), System.Drawing.ContentAlignment)
+        Me.btnMenu.TextImageRelation = CType(ResourceReader.ReadInt(2224), System.Windows.Forms.TextImageRelation)
+        Me.btnMenu.UseVisualStyleBackColor = ResourceReader.ReadInt(2228) <> 0
         '
         'statusStrip1
         '
@@ -556,12 +550,12 @@ Partial Class frmMain
         Me.AutoScaleMode = CType(ResourceReader.ReadInt(2328), System.Windows.Forms.AutoScaleMode)
         Me.ClientSize = New System.Drawing.Size(ResourceReader.ReadInt(2332), ResourceReader.ReadInt(2336))
         Me.Controls.Add(Me.userControl1)
-        Me.Controls.Add(Me.button4)
+        Me.Controls.Add(Me.btnMenu)
         Me.Controls.Add(Me.label22)
         Me.Controls.Add(Me.tableLayoutPanel1)
         Me.Controls.Add(Me.tabMain)
         Me.Controls.Add(Me.picLogo)
-        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.lblVersion, Me.lblReaderStatus, Me.lblBarcodeStatus, Me.lblGalaxyTrackDBStatus, Me.lblBanjoDBStatus, Me.btnMenu})
+        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.lblVersion, Me.lblReaderStatus, Me.lblBarcodeStatus, Me.lblGalaxyTrackDBStatus, Me.lblBanjoDBStatus})
         Me.Font = New System.Drawing.Font(StringResources.GetString(4040), ResourceReader.ReadFloat(2340), CType(ResourceReader.ReadInt(2344), System.Drawing.FontStyle), CType(ResourceReader.ReadInt(2348), System.Drawing.GraphicsUnit), CByte(ResourceReader.ReadInt(2352)))
         Me.Icon = CType(resources.GetObject(StringResources.GetString(3940)), System.Drawing.Icon)
         Me.MinimumSize = New System.Drawing.Size(ResourceReader.ReadInt(2356), ResourceReader.ReadInt(2360))
@@ -572,10 +566,10 @@ Partial Class frmMain
         CType(Me.tabMain, System.ComponentModel.ISupportInitialize).EndInit()
         Me.tabMain.ResumeLayout(ResourceReader.ReadInt(2368) <> 0)
         Me.xtraTabPage1.ResumeLayout(ResourceReader.ReadInt(2372) <> 0)
-        Me.xtraTabPage2.ResumeLayout(ResourceReader.ReadInt(2376) <> 0)
-        Me.xtraTabPage2.PerformLayout()
-        Me.xtraTabPage3.ResumeLayout(ResourceReader.ReadInt(2380) <> 0)
-        Me.xtraTabPage3.PerformLayout()
+        Me.tabBarcode.ResumeLayout(ResourceReader.ReadInt(2376) <> 0)
+        Me.tabBarcode.PerformLayout()
+        Me.tabDisplayRecord.ResumeLayout(ResourceReader.ReadInt(2380) <> 0)
+        Me.tabDisplayRecord.PerformLayout()
         Me.tableLayoutPanel1.ResumeLayout(ResourceReader.ReadInt(2384) <> 0)
         Me.tableLayoutPanel1.PerformLayout()
         Me.statusStrip1.ResumeLayout(ResourceReader.ReadInt(2388) <> 0)
@@ -586,15 +580,10 @@ Partial Class frmMain
     Friend WithEvents picLogo As System.Windows.Forms.PictureBox
     Friend WithEvents tabMain As DevExpress.XtraTab.XtraTabControl
     Friend WithEvents xtraTabPage1 As DevExpress.XtraTab.XtraTabPage
-    Friend WithEvents xtraTabPage2 As DevExpress.XtraTab.XtraTabPage
-    Friend WithEvents xtraTabPage3 As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents xtraTabPage4 As DevExpress.XtraTab.XtraTabPage
     Friend WithEvents labelControl1 As DevExpress.XtraEditors.LabelControl
-    Friend WithEvents button1 As System.Windows.Forms.Button
     Friend WithEvents button2 As System.Windows.Forms.Button
     Friend WithEvents button3 As System.Windows.Forms.Button
-    Friend WithEvents button4 As System.Windows.Forms.Button
-    Friend WithEvents textBox1 As System.Windows.Forms.TextBox
     Friend WithEvents label4 As System.Windows.Forms.Label
     Friend WithEvents label5 As System.Windows.Forms.Label
     Friend WithEvents label7 As System.Windows.Forms.Label
