@@ -59,7 +59,7 @@ Public Class AppSettings
     Public Property RequestTimeout As Double
     Public Property PingTimeout As Double
     Public Property RetryCount As Integer
-    Public Property PollInterval As Double
+    Public Property PollInterval As Double = 1
     Public Property ReportTime As Double
     Public Property PrintPageBufferSize As Byte
     Public Property PrintTimeout As Double

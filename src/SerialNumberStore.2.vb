@@ -73,8 +73,8 @@ Partial Public Class SerialNumberStore
         Catch
             Return False
         End Try
-        ' LastSN is changed only when a row is read.
-        If rdr.Read Then
+        ' LastSN is changed only when a row with a serial number is read; max() of no rows is NULL.
+        If rdr.Read AndAlso Not rdr.IsDBNull(rdr.GetOrdinal("SerialNumber")) Then
             Dim values(rdr.FieldCount - 1) As Object
             rdr.GetValues(values)
 
