@@ -1,3 +1,4 @@
+Imports System.Reflection
 Imports System.Threading
 
 Public Class DBManagerTests
@@ -20,10 +21,31 @@ Public Class DBManagerTests
         End With
     End Sub
 
+    ''' <summary>
+    ''' Sets both services back to Unknown, as at the program's start, runs the action and returns the
+    ''' state changes that DBManager raised meanwhile.
+    ''' </summary>
+    Private Shared Function ChangesDuring(action As Action) As List(Of String)
+        For Each field As String In {"GalaxyTrack_Db_Status", "BanjoDBStatus"}
+            CType(GetType(DBManager).GetField(field, BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), ServiceStatus).State = ServiceStatus.ServiceState.Unknown
+        Next
+        Dim changes As New List(Of String)
+        Dim handler As ServiceStateChangedDelegate = Sub(status) changes.Add(status.ServiceName & "=" & status.State.ToString())
+        AddHandler DBManager.DBConnectionStateChange, handler
+        Try
+            action()
+        Finally
+            RemoveHandler DBManager.DBConnectionStateChange, handler
+        End Try
+        Return changes
+    End Function
+
     <Fact>
     Public Sub ALookupWithoutItsDatabaseFindsNoJob()
         UseUnreachableDatabases()
-        Dim job As BanjoJob = DBManager.LookupBanjoJobByJobNo("J1001")
+        Dim job As BanjoJob = Nothing
+        ' The lookup tries the Banjo database, which reports itself closed.
+        Assert.Equal({DBManager.BanjoDB_ServiceName & "=Closed"}, ChangesDuring(Sub() job = DBManager.LookupBanjoJobByJobNo("J1001")))
         Assert.Null(job.JobOrder)
         Assert.Null(job.fparent)
         Assert.Equal(0.0, job.fquantity)
@@ -32,29 +54,19 @@ Public Class DBManagerTests
     <Fact>
     Public Sub ConnectionChecksReportEachServiceChangeOnce()
         UseUnreachableDatabases()
-        Dim changes As New List(Of String)
-        Dim handler As ServiceStateChangedDelegate = Sub(status) changes.Add(status.ServiceName & "=" & status.State.ToString())
-        AddHandler DBManager.DBConnectionStateChange, handler
-        Try
-            For attempt As Integer = 1 To 2
-                Assert.False(DBManager.TestConnection(App.Configuration.GalaxyTrackConnectionString))
-                Assert.False(DBManager.CheckConnectionAsync(App.Configuration.AltDatabaseConnectionString, CancellationToken.None).Result)
-            Next
-            ' Each service went to Closed once at most (an earlier test may have got there first), and
-            ' the repeated failures raised nothing more.
-            Dim expected As String() = {DBManager.GalaxyTrackDB_ServiceName & "=Closed", DBManager.BanjoDB_ServiceName & "=Closed"}
-            Assert.All(changes, Sub(change) Assert.Contains(change, expected))
-            Assert.Equal(changes.Count, changes.Distinct().Count())
-            Assert.False(DBManager.IsServiceRunning(DBManager.GalaxyTrackDB_ServiceName))
-            Assert.False(DBManager.IsServiceRunning(DBManager.BanjoDB_ServiceName))
+        Dim changes As List(Of String) = ChangesDuring(Sub()
+                                                           For attempt As Integer = 1 To 2
+                                                               Assert.False(DBManager.TestConnection(App.Configuration.GalaxyTrackConnectionString))
+                                                               Assert.False(DBManager.CheckConnectionAsync(App.Configuration.AltDatabaseConnectionString, CancellationToken.None).Result)
+                                                           Next
+                                                       End Sub)
+        ' Each service went to Closed once, and the repeated failures raised nothing more.
+        Assert.Equal({DBManager.GalaxyTrackDB_ServiceName & "=Closed", DBManager.BanjoDB_ServiceName & "=Closed"}, changes)
+        Assert.False(DBManager.IsServiceRunning(DBManager.GalaxyTrackDB_ServiceName))
+        Assert.False(DBManager.IsServiceRunning(DBManager.BanjoDB_ServiceName))
 
-            ' A connection string that is not configured updates no status.
-            Dim count As Integer = changes.Count
-            Assert.False(DBManager.TestConnection("Data Source=" & ClosingServer.Address & ";User ID=u;Password=p"))
-            Assert.Equal(count, changes.Count)
-        Finally
-            RemoveHandler DBManager.DBConnectionStateChange, handler
-        End Try
+        ' A connection string that is not configured updates no status.
+        Assert.Empty(ChangesDuring(Sub() Assert.False(DBManager.TestConnection("Data Source=" & ClosingServer.Address & ";User ID=u;Password=p"))))
     End Sub
 
     <Fact>

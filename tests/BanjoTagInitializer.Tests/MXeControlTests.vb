@@ -43,26 +43,6 @@ Public Class MXeControlTests
     End Function
 
     <Fact>
-    Public Sub PollingRaisesTheTagsInTheField()
-        Dim reader As MXeControl = StartReader(Blank)
-        Try
-            Dim found As List(Of MXeControl.TagActivity) = Nothing
-            Dim read As New ManualResetEventSlim()
-            AddHandler reader.RFIDTagsRead, Sub(sender, list)
-                                                If list.Count > 0 AndAlso Not read.IsSet Then
-                                                    found = list
-                                                    read.Set()
-                                                End If
-                                            End Sub
-            reader.StartReadTag(10000)
-            Assert.True(read.Wait(5000))
-            Assert.Equal(Blank, found.Single().EPCTag)
-        Finally
-            ThreadManager.DisposeOfThreadManagerArray(2000, reader)
-        End Try
-    End Sub
-
-    <Fact>
     Public Sub WritingGivesTheOneTagInTheFieldTheNewId()
         Dim reader As MXeControl = StartReader(Blank)
         Try

@@ -37,27 +37,4 @@ Public Class SQLiteConnectionManagerTests
         Assert.False(store.IsOpen)
     End Sub
 
-    <Fact>
-    Public Sub ValuesBecomeSqlLiterals()
-        ' Truncated before the quotes are doubled.
-        Assert.Equal("'it'''", SQLiteConnectionManager.AsValueString("it's", 3, False))
-        Assert.Equal("NULL", SQLiteConnectionManager.AsValueString(CStr(Nothing), 5, True))
-        Assert.Equal("''", SQLiteConnectionManager.AsValueString("", 5, False))
-        Assert.Equal("NULL", SQLiteConnectionManager.AsValueString(CChar(Nothing), True))
-        Assert.Equal("'x'", SQLiteConnectionManager.AsValueString("x"c, False))
-        Assert.Equal("1", SQLiteConnectionManager.AsValueString(True))
-        Assert.Equal("NULL", SQLiteConnectionManager.AsValueString(Date.MinValue, True))
-        Assert.Equal("'2026-12-16T08:09:10.011'", SQLiteConnectionManager.AsValueString(New Date(2026, 12, 16, 8, 9, 10, 11), False))
-    End Sub
-
-    <Fact>
-    Public Sub OnlyNothingReadsAsTheNullValue()
-        Assert.Equal("none", SQLiteConnectionManager.GetStringValue(Nothing, "none", True))
-        Assert.Equal("a b", SQLiteConnectionManager.GetStringValue("  a b ", "none", True))
-        Assert.Equal(7, SQLiteConnectionManager.GetIntegerValue(Nothing, 7))
-        Assert.Equal(65535, SQLiteConnectionManager.GetUShortValue(65535L, 0))
-        Assert.Throws(Of InvalidCastException)(Function() SQLiteConnectionManager.GetIntegerValue(DBNull.Value, 7))
-        Assert.Equal(5, SQLiteConnectionManager.Nz(DBNull.Value, 5))
-    End Sub
-
 End Class

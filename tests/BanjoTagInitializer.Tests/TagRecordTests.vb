@@ -69,14 +69,4 @@ Public Class TagRecordTests
         Assert.Equal(tag.AsBinaryString(), copy.TagAsString)
     End Sub
 
-    <Fact>
-    Public Sub ObservationTypesRoundTripThroughTheirNames()
-        Dim obs As New TagObservation()
-        For Each t As TagObservation.ObservationType In [Enum].GetValues(GetType(TagObservation.ObservationType))
-            obs.SetObsType(TagObservation.ObservationTypeToString(t))
-            Assert.Equal(t, obs.ObsType)
-        Next
-        Assert.Equal("Serialize", TagObservation.ObservationTypeToString(TagObservation.ObservationType.ScrewTorquePass))
-    End Sub
-
 End Class

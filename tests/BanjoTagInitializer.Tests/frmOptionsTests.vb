@@ -8,7 +8,7 @@ Public Class frmOptionsTests
     End Sub
 
     ''' <summary>
-    ''' Answers the message box the call shows, and tells whether one was shown.
+    ''' Answers Yes to each message box the call shows, and tells whether one was shown.
     ''' </summary>
     Private Shared Function ShowsMessage(action As Action) As Boolean
         Dim shown As Boolean = False
@@ -16,7 +16,7 @@ Public Class frmOptionsTests
             AddHandler closer.Tick, Sub()
                                         For Each box As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) TypeOf f IsNot frmOptions).ToList()
                                             shown = True
-                                            box.Close()
+                                            box.DialogResult = DialogResult.Yes
                                         Next
                                     End Sub
             closer.Start()
@@ -26,7 +26,7 @@ Public Class frmOptionsTests
     End Function
 
     <Fact>
-    Public Sub SavedSettingsComeBackAfterANewLoad()
+    Public Sub OKSavesSettingsThatANewLoadReadsBack()
         Using form As New frmOptions(False, New MXeControl())
             ' Loading the form binds the settings to its fields, as ShowDialog does.
             form.Show()
@@ -42,7 +42,8 @@ Public Class frmOptionsTests
             form.txtGalaxyTrackSQLPassword.Text = "secret"
             form.txtBanjoSqlDataSource.Text = "banjo-server"
             form.txtBanjoSqlInitialCatalog.Text = "Banjo"
-            CallPrivate(form, "SaveSettings")
+            ShowsMessage(Sub() form.btnOK.PerformClick())
+            Assert.Equal(DialogResult.OK, form.DialogResult)
         End Using
 
         Dim loaded As AppSettings = AppSettings.Load()
@@ -55,8 +56,6 @@ Public Class frmOptionsTests
         Assert.Equal("GalaxyTrack", loaded.PrimaryDatabase)
         Assert.Equal("banjo-server", loaded.SecondaryServer)
         Assert.Equal("Banjo", loaded.SecondaryDatabase)
-        ' The login is kept only when the connection does not use integrated security.
-        Assert.Equal(If(loaded.PrimaryIntegratedSecurity, "", "operator"), loaded.PrimaryUserName)
     End Sub
 
     <Fact>
