@@ -11,9 +11,6 @@ Namespace NorthernApex.FTDI
             FT232BM
             FT2232
             FT232R
-            FT2232H
-            FT4232H
-            FT232H
         End Enum
 
         Public Enum StatusCode
@@ -25,21 +22,15 @@ Namespace NorthernApex.FTDI
         End Enum
 
         Public Enum Data_Bits
-            SevenDataBits = 7
             EightDataBits = 8
         End Enum
 
         Public Enum Parity
             NONE = 0
-            ODD
-            EVEN
-            MARK
-            SPACE
         End Enum
 
         Public Enum Stop_Bits
             Stop_Bit_1 = 0
-            Stop_Bit_2
         End Enum
 
         Public Class DeviceInfo
@@ -55,20 +46,6 @@ Namespace NorthernApex.FTDI
             status = StatusCode.DEVICE_NOT_FOUND
             Return False
         End Function
-
-        ''' <summary>
-        ''' The attached device with this serial number; Nothing here.
-        ''' </summary>
-        Friend Shared Function FindDevice(serialNumber As String) As DeviceInfo
-            Dim devices As List(Of DeviceInfo) = Nothing
-            Dim status As StatusCode
-            If ListDevices(devices, status) AndAlso devices IsNot Nothing Then
-                For Each d As DeviceInfo In devices
-                    If String.Equals(d.SerialNumber, serialNumber, StringComparison.OrdinalIgnoreCase) Then Return d
-                Next
-            End If
-            Return Nothing
-        End Function
     End Class
 
     ''' <summary>
@@ -76,36 +53,21 @@ Namespace NorthernApex.FTDI
     ''' device is attached (always, here).
     ''' </summary>
     Public Class FTDIUSBConnection
-        Private mIsOpen As Boolean
-
         Public Sub New(serialNumber As String, baudRate As Integer, dataBits As FTDI.Data_Bits, parity As FTDI.Parity, stopBits As FTDI.Stop_Bits)
             Me.SerialNumber = serialNumber
             Me.BaudRate = baudRate
-            Me.DataBits = dataBits
-            Me.Parity = parity
-            Me.StopBits = stopBits
         End Sub
 
         Public ReadOnly Property SerialNumber As String
         Public ReadOnly Property BaudRate As Integer
-        Public ReadOnly Property DataBits As FTDI.Data_Bits
-        Public ReadOnly Property Parity As FTDI.Parity
-        Public ReadOnly Property StopBits As FTDI.Stop_Bits
 
-        Public ReadOnly Property IsOpen As Boolean
-            Get
-                Return mIsOpen
-            End Get
-        End Property
-
+        ''' <summary>
+        ''' Opens when ListDevices lists a device with this serial number.
+        ''' </summary>
         Friend Function Open() As Boolean
-            mIsOpen = FTDI.FindDevice(SerialNumber) IsNot Nothing
-            Return mIsOpen
+            Dim devices As List(Of FTDI.DeviceInfo) = Nothing
+            Return FTDI.ListDevices(devices, Nothing) AndAlso devices.Exists(Function(d) d.SerialNumber = SerialNumber)
         End Function
-
-        Friend Sub Close()
-            mIsOpen = False
-        End Sub
     End Class
 
 End Namespace

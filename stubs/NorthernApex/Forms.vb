@@ -12,7 +12,6 @@ Namespace NorthernApex.Windows.Forms
     ''' raises ControlValidated.
     ''' </summary>
     Public Class FormValidator
-        Implements IDisposable
 
         Public Event ControlValidated(control As Control, isValid As Boolean)
         Public Event MovingFocusToControl(control As Control)
@@ -174,14 +173,6 @@ Namespace NorthernApex.Windows.Forms
         Private Shared Sub SetReadOnly(control As Control, isReadOnly As Boolean)
             Dim box As TextBoxBase = TryCast(control, TextBoxBase)
             If box IsNot Nothing Then box.ReadOnly = isReadOnly
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            For Each c As Control In mOrder.ToArray()
-                RemoveControl(c)
-            Next
-            If mErrors IsNot Nothing Then mErrors.Dispose()
-            mErrors = Nothing
         End Sub
     End Class
 

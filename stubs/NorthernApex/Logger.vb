@@ -24,7 +24,6 @@ Namespace NorthernApex.Logger
         Public Enum LogLevel As Integer
             Debug = 0
             Info = 1
-            Warning = 2
             [Error] = 3
             Lvl_INF_INFO = Info
             Lvl_ERR_ERROR = [Error]
@@ -89,7 +88,6 @@ Namespace NorthernApex.Logger
             Select Case level
                 Case LogLevel.Debug : Return "DEBUG"
                 Case LogLevel.Info : Return "INFO"
-                Case LogLevel.Warning : Return "WARN"
                 Case LogLevel.Error : Return "ERROR"
                 Case Else : Return CInt(level).ToString(CultureInfo.InvariantCulture)
             End Select
@@ -110,12 +108,6 @@ Namespace NorthernApex
         Public Sub New(level As Logger.LogLevel)
             mLevel = level
         End Sub
-
-        Public ReadOnly Property Level As Logger.LogLevel
-            Get
-                Return mLevel
-            End Get
-        End Property
 
         Friend Function Accepts(level As Logger.LogLevel) As Boolean
             Return level >= mLevel

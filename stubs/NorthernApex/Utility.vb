@@ -1,7 +1,6 @@
 ' Stand-in for the maker's NorthernApex.Utility helpers (BlockingQueue, ByteReader, ByteWriter,
 ' ArrayEx) and the extension methods (module NorthernApex.UtilityExtensions), written from the
 ' calls in src/ (not the maker's code).
-Imports System.Collections
 Imports System.IO
 Imports System.Runtime.CompilerServices
 Imports System.Text
@@ -35,14 +34,6 @@ Namespace NorthernApex.Utility
             Get
                 SyncLock mLock
                     Return mItems.Count = 0
-                End SyncLock
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                SyncLock mLock
-                    Return mItems.Count
                 End SyncLock
             End Get
         End Property
@@ -179,10 +170,10 @@ Namespace NorthernApex
     ''' <summary>
     ''' The helpers src calls on values. They sit in the root namespace NorthernApex, because src
     ''' calls them in files that import only NorthernApex. AsString(UInt16(), ...) and IsEmptyString
-    ''' are extension methods. SafeObject and AsString(Object) are plain functions: Visual Basic
-    ''' binds no extension method on a receiver typed Object (x.AsString late-binds and fails at run
-    ''' time), and an Object extension called by its bare name inside a class binds to Me. Call them
-    ''' as SafeObject(x) / AsString(x) with Imports NorthernApex, or UtilityExtensions.SafeObject(x).
+    ''' are extension methods. SafeObject is a plain function: Visual Basic binds no extension method
+    ''' on a receiver typed Object, and an Object extension called by its bare name inside a class
+    ''' binds to Me. Call it as SafeObject(x) with Imports NorthernApex, or
+    ''' UtilityExtensions.SafeObject(x).
     ''' </summary>
     Public Module UtilityExtensions
 
@@ -194,26 +185,6 @@ Namespace NorthernApex
             Dim c As ICloneable = TryCast(value, ICloneable)
             If c IsNot Nothing Then Return c.Clone()
             Return value
-        End Function
-
-        ''' <summary>
-        ''' Text for any value: "" for Nothing, hex words for a UInt16 array, hex bytes for a byte
-        ''' array, the items joined by ", " for other collections, ToString otherwise.
-        ''' </summary>
-        Public Function AsString(value As Object) As String
-            If value Is Nothing Then Return ""
-            If TypeOf value Is String Then Return DirectCast(value, String)
-            If TypeOf value Is UInt16() Then Return Utility.ArrayEx.AsString(DirectCast(value, UInt16()), " ", "")
-            If TypeOf value Is Byte() Then Return BitConverter.ToString(DirectCast(value, Byte())).Replace("-", " ")
-            Dim items As IEnumerable = TryCast(value, IEnumerable)
-            If items IsNot Nothing Then
-                Dim parts As New List(Of String)
-                For Each item As Object In items
-                    parts.Add(AsString(item))
-                Next
-                Return String.Join(", ", parts)
-            End If
-            Return value.ToString()
         End Function
 
         <Extension>

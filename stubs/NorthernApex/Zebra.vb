@@ -6,20 +6,10 @@ Namespace NorthernApex.Zebra.BarcodeEngine
 
     Public Enum ActionCommand
         SCAN_ENABLE = 0
-        SCAN_DISABLE
-        AIM_ON
-        AIM_OFF
-        LED_ON
-        LED_OFF
-        BEEP
     End Enum
 
     Public Enum USBHostMode
-        USB_HIDKB = 0
-        USB_IBMHID
-        USB_OPOS
-        USB_SNAPI
-        USB_COM
+        USB_COM = 4
     End Enum
 
     ''' <summary>
@@ -47,80 +37,64 @@ Namespace NorthernApex.Zebra.BarcodeEngine
     End Class
 
     Public Class BarcodeEngine
-        Implements IDisposable
-
         Public Delegate Sub BarcodeReadDelegate(scanner As scanner, barcode As BarcodeScanData)
         Public Delegate Sub ScannerConnectionChangeDelegate(scanner As scanner, connected As Boolean)
 
         Public Event BarcodeRead As BarcodeReadDelegate
         Public Event ScannerConnectionChange As ScannerConnectionChangeDelegate
 
-        Private ReadOnly mScanners As New List(Of scanner)
-        Private mStatusEventCount As Integer
-        Private mClosed As Boolean
-
         ''' <summary>All scanners the engine knows: none.</summary>
         Public ReadOnly Property ScannerCount As Integer
             Get
-                Return mScanners.Count
+                Return 0
             End Get
         End Property
 
         Public ReadOnly Property ConnectedScannerCount As Integer
             Get
-                Return mScanners.Count
+                Return 0
             End Get
         End Property
 
         Public ReadOnly Property ScannerList As List(Of scanner)
             Get
-                Return New List(Of scanner)(mScanners)
+                Return New List(Of scanner)
             End Get
         End Property
 
         ''' <summary>Scanner status events received so far: none.</summary>
         Public ReadOnly Property StatusEventCount As Integer
             Get
-                Return mStatusEventCount
+                Return 0
             End Get
         End Property
 
-        ' True when a scanner with this id is attached and the engine is open.
-        Private Function Knows(scannerId As Integer) As Boolean
-            Return Not mClosed AndAlso mScanners.Exists(Function(s) s.ScannerID = scannerId)
-        End Function
-
         Public Function ClaimScanner(scannerId As Integer) As Boolean
-            Return Knows(scannerId)
+            Return False
         End Function
 
         Public Function SendAction(scannerId As Integer, action As ActionCommand) As Boolean
-            Return Knows(scannerId)
+            Return False
         End Function
 
         Public Function PerformAction(scannerId As Integer, action As ActionCommand) As Boolean
-            Return Knows(scannerId)
+            Return False
         End Function
 
         Public Function PingScanner(scannerId As Integer) As Boolean
-            Return Knows(scannerId)
+            Return False
         End Function
 
         Public Function AllowRequestsFromHost(scannerId As Integer, mode As USBHostMode, silent As Boolean, permanent As Boolean) As Boolean
-            Return Knows(scannerId)
+            Return False
         End Function
 
         Public Function ActivateScanner(scannerId As Integer, mode As USBHostMode, silent As Boolean, permanent As Boolean) As Boolean
-            Return Knows(scannerId)
+            Return False
         End Function
 
-        ''' <summary>Releases the engine; later commands fail.</summary>
+        ''' <summary>Releases the engine: no scanner is held here.</summary>
         Public Sub Close()
-            mClosed = True
-        End Sub
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            Close()
         End Sub
     End Class
 

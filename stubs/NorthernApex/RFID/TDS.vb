@@ -11,8 +11,6 @@ Namespace NorthernApex.RFID.EPCglobal.TDS
     Public Class EPCEncoding
         Implements ICloneable
 
-        Private Const RawUriPrefix As String = "urn:epc:raw:"
-
         ' Never changed after construction, so clones may share it.
         Private ReadOnly mWords As UInt16()
 
@@ -29,12 +27,6 @@ Namespace NorthernApex.RFID.EPCglobal.TDS
         Friend ReadOnly Property WordCount As Integer
             Get
                 Return mWords.Length
-            End Get
-        End Property
-
-        Friend ReadOnly Property Header As Byte
-            Get
-                Return CByte(mWords(0) >> 8)
             End Get
         End Property
 
@@ -75,7 +67,7 @@ Namespace NorthernApex.RFID.EPCglobal.TDS
         ''' A readable URI of the EPC; for a plain EPC the raw form "urn:epc:raw:96.x3000...".
         ''' </summary>
         Public Overridable Function AsString_TDS_1_5_ENC() As String
-            Return RawUriPrefix & (mWords.Length * 16).ToString(CultureInfo.InvariantCulture) & ".x" & AsHexString()
+            Return "urn:epc:raw:" & (mWords.Length * 16).ToString(CultureInfo.InvariantCulture) & ".x" & AsHexString()
         End Function
 
         Public Function Clone() As EPCEncoding
@@ -87,38 +79,16 @@ Namespace NorthernApex.RFID.EPCglobal.TDS
         End Function
 
         ''' <summary>
-        ''' Reads an EPC from its AsBinaryString form (only 0 and 1, a multiple of 16 characters),
-        ''' its AsHexString form (a multiple of 4 hex digits; an "0x" prefix and white space are
-        ''' allowed) or the raw URI "urn:epc:raw:N.xHEX". The result is a VALVE128 or EVXA96 when
-        ''' length and header match one, a plain EPCEncoding otherwise. On failure result is
-        ''' Nothing and False is returned. A text of only 0s and 1s whose length is a multiple of 16
-        ''' is read as binary.
+        ''' Reads an EPC from its AsBinaryString form (only 0 and 1, a multiple of 16 characters).
+        ''' The result is a VALVE128 or EVXA96 when length and header match one, a plain
+        ''' EPCEncoding otherwise. On failure result is Nothing and False is returned.
         ''' </summary>
         Public Shared Function TryParse(text As String, ByRef result As EPCEncoding) As Boolean
             result = Nothing
             If text Is Nothing Then Return False
             Dim s As String = text.Trim()
-            If s.Length = 0 Then Return False
-
-            Dim words As UInt16() = Nothing
-            If s.StartsWith(RawUriPrefix, StringComparison.OrdinalIgnoreCase) Then
-                Dim parts As String() = s.Substring(RawUriPrefix.Length).Split("."c)
-                Dim bits As Integer
-                If parts.Length = 2 AndAlso Integer.TryParse(parts(0), NumberStyles.None, CultureInfo.InvariantCulture, bits) _
-                   AndAlso parts(1).StartsWith("x", StringComparison.OrdinalIgnoreCase) Then
-                    words = ParseHex(parts(1).Substring(1))
-                    If words IsNot Nothing AndAlso words.Length * 16 <> bits Then words = Nothing
-                End If
-            ElseIf IsBinaryText(s) Then
-                words = ParseBinary(s)
-            Else
-                Dim hex As String = s
-                If hex.StartsWith("0x", StringComparison.OrdinalIgnoreCase) Then hex = hex.Substring(2)
-                words = ParseHex(hex)
-            End If
-
-            If words Is Nothing Then Return False
-            result = FromWords(words)
+            If s.Length = 0 OrElse Not IsBinaryText(s) Then Return False
+            result = FromWords(ParseBinary(s))
             Return True
         End Function
 
@@ -145,22 +115,6 @@ Namespace NorthernApex.RFID.EPCglobal.TDS
             Dim words(s.Length \ 16 - 1) As UInt16
             For i As Integer = 0 To words.Length - 1
                 words(i) = Convert.ToUInt16(s.Substring(i * 16, 16), 2)
-            Next
-            Return words
-        End Function
-
-        Private Shared Function ParseHex(s As String) As UInt16()
-            Dim sb As New StringBuilder()
-            For Each c As Char In s
-                If Char.IsWhiteSpace(c) Then Continue For
-                If Not Uri.IsHexDigit(c) Then Return Nothing
-                sb.Append(c)
-            Next
-            If sb.Length = 0 OrElse sb.Length Mod 4 <> 0 Then Return Nothing
-            Dim hex As String = sb.ToString()
-            Dim words(hex.Length \ 4 - 1) As UInt16
-            For i As Integer = 0 To words.Length - 1
-                words(i) = UInt16.Parse(hex.Substring(i * 4, 4), NumberStyles.AllowHexSpecifier, CultureInfo.InvariantCulture)
             Next
             Return words
         End Function

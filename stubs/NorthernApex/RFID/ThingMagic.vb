@@ -23,41 +23,19 @@ Namespace NorthernApex.RFID.ThingMagic
 
     Public Enum RegionCodes
         Unspecified = 0
-        NA
-        EU
-        KR
-        [IN]
-        JP
-        PRC
-        Open
     End Enum
 
     Public Enum ReaderConfigCode
         UniqueByAntenna = 0
-        TransmitPowerSave
-        ExtendedEPC
-        SafetyAntennaCheck
-        SafetyTemperatureCheck
-        RecordHighestRSSI
-        UniqueByData
     End Enum
 
     Public Enum ProtocolValue
         None = 0
-        ISO180006B
-        Gen2
     End Enum
 
     <Flags>
     Public Enum MetaDataFlags
         None = 0
-        ReadCount = 1
-        RSSI = 2
-        AntennaId = 4
-        Frequency = 8
-        Timestamp = 16
-        Protocol = 32
-        Data = 64
     End Enum
 
     ''' <summary>
@@ -72,23 +50,19 @@ Namespace NorthernApex.RFID.ThingMagic
     ''' <summary>
     ''' Selects the tags whose memory (Contents), from bit Address on, equals the bits of Data
     ''' (Invert selects the others). The number of bits compared is the one given to the command
-    ''' using the filter (GEN2WriteTagData's bit length); Length is kept as given.
+    ''' using the filter (GEN2WriteTagData's bit length).
     ''' </summary>
     Public Class SelectFilter
         Public Sub New(contents As SelectContents, invert As Boolean, truncate As Boolean, address As UInt32, length As UInt16, data As Byte())
             Me.Contents = contents
             Me.Invert = invert
-            Me.Truncate = truncate
             Me.Address = address
-            Me.Length = length
             Me.Data = If(data, New Byte() {})
         End Sub
 
         Public ReadOnly Property Contents As SelectContents
         Public ReadOnly Property Invert As Boolean
-        Public ReadOnly Property Truncate As Boolean
         Public ReadOnly Property Address As UInt32
-        Public ReadOnly Property Length As UInt16
         Public ReadOnly Property Data As Byte()
 
         Friend Function Selects(tag As C1G2.RFIDTag, bitCount As UInt32) As Boolean
@@ -97,8 +71,6 @@ Namespace NorthernApex.RFID.ThingMagic
             Select Case Contents
                 Case SelectContents.EPC
                     memory = tag.EPCData.AsWords()
-                Case SelectContents.TID
-                    memory = If(tag.TID, New UInt16() {})
                 Case Else
                     memory = New UInt16() {}
             End Select
@@ -127,10 +99,6 @@ Namespace NorthernApex.RFID.ThingMagic
 
         Public ReadOnly Property HardwareVersion As UInt32
         Public ReadOnly Property SoftwareVersion As String
-
-        Public Overrides Function ToString() As String
-            Return String.Format("HW {0:X8}, SW {1}", HardwareVersion, SoftwareVersion)
-        End Function
     End Class
 
     ''' <summary>
@@ -159,7 +127,7 @@ Namespace NorthernApex.RFID.ThingMagic
         Private mBaudRate As Integer
         Private mErrorCode As Integer
         Private ReadOnly mBuffer As New List(Of C1G2.RFIDTag)
-        Private mRegion As RegionCodes = RegionCodes.NA
+        Private mRegion As RegionCodes
         Private ReadOnly mInfo As New ReaderInformation(&H1000000UI, "stand-in")
 
         ''' <summary>
@@ -356,16 +324,16 @@ Namespace NorthernApex.RFID.ThingMagic
         End Function
 
         ''' <summary>
-        ''' Inventories the field on the selected antennas (All: every antenna), reading wordCount
-        ''' words from bank at word address for each tag, up to maxTags tags (0: no limit). The
-        ''' tags found wait in the tag buffer for TagMetaDataGet; tagCount is their number (at most
-        ''' 255).
+        ''' Inventories the field on the selected antennas (All: every antenna), up to maxTags tags
+        ''' (0: no limit). No memory bank is read (bank, address and wordCount are taken as given), so
+        ''' each tag's TagData is empty. The tags found wait in the tag buffer for TagMetaDataGet;
+        ''' tagCount is their number (at most 255).
         ''' </summary>
         Public Function GEN2TagInventory(antennas As AntennaSelection, bank As C1G2.MemoryBank, address As UInt32, wordCount As Byte, maxTags As UInt16, ByRef tagCount As Byte) As Boolean
             tagCount = 0
             SyncLock mLock
                 If Not CheckConnected() Then Return False
-                Dim found As Integer = Inventory(antennas, bank, address, wordCount, maxTags)
+                Dim found As Integer = Inventory(antennas, maxTags)
                 tagCount = CByte(Math.Min(found, 255))
                 Return True
             End SyncLock
@@ -378,7 +346,7 @@ Namespace NorthernApex.RFID.ThingMagic
             tagCount = 0
             SyncLock mLock
                 If Not CheckConnected() Then Return False
-                Dim found As Integer = Inventory(AntennaSelection.All, C1G2.MemoryBank.EPC, 0UI, 0, maxTags)
+                Dim found As Integer = Inventory(AntennaSelection.All, maxTags)
                 tagCount = CByte(Math.Min(found, 255))
                 Return True
             End SyncLock
@@ -440,42 +408,18 @@ Namespace NorthernApex.RFID.ThingMagic
         End Function
 
         ' Copies the selected field tags into the buffer; returns how many were added.
-        Private Function Inventory(antennas As AntennaSelection, bank As C1G2.MemoryBank, address As UInt32, wordCount As Integer, maxTags As UInt16) As Integer
+        Private Function Inventory(antennas As AntennaSelection, maxTags As UInt16) As Integer
             Dim found As Integer = 0
             SyncLock sField
                 For Each tag As C1G2.RFIDTag In sField
                     If maxTags <> 0 AndAlso found >= maxTags Then Exit For
                     If tag Is Nothing OrElse tag.EPCData Is Nothing Then Continue For
                     If antennas <> AntennaSelection.All AndAlso tag.Antenna <> CInt(antennas) Then Continue For
-                    Dim seen As New C1G2.RFIDTag(tag.EPCData.Clone(), tag.Antenna, tag.RSSI)
-                    seen.TID = If(tag.TID Is Nothing, Nothing, CType(tag.TID.Clone(), UInt16()))
-                    seen.TagData = ReadBank(tag, bank, address, wordCount)
-                    mBuffer.Add(seen)
+                    mBuffer.Add(New C1G2.RFIDTag(tag.EPCData.Clone(), tag.Antenna, tag.RSSI))
                     found += 1
                 Next
             End SyncLock
             Return found
-        End Function
-
-        ' wordCount words of the bank from word address on, as far as the bank reaches.
-        Private Shared Function ReadBank(tag As C1G2.RFIDTag, bank As C1G2.MemoryBank, address As UInt32, wordCount As Integer) As UInt16()
-            If wordCount <= 0 Then Return New UInt16() {}
-            Dim memory As UInt16()
-            Select Case bank
-                Case C1G2.MemoryBank.Reserved
-                    memory = New UInt16(3) {}                   ' kill and access passwords, zero
-                Case C1G2.MemoryBank.EPC
-                    memory = New EPCMemory(tag.EPCData).BankWords()
-                Case C1G2.MemoryBank.TID
-                    memory = If(tag.TID, New UInt16() {})
-                Case Else
-                    memory = New UInt16() {}
-            End Select
-            If address >= CUInt(memory.Length) Then Return New UInt16() {}
-            Dim n As Integer = Math.Min(wordCount, memory.Length - CInt(address))
-            Dim result(n - 1) As UInt16
-            Array.Copy(memory, CInt(address), result, 0, n)
-            Return result
         End Function
 
     End Class
