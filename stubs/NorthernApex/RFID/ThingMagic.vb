@@ -43,8 +43,6 @@ Namespace NorthernApex.RFID.ThingMagic
     ''' </summary>
     Public Enum SelectContents
         EPC = 0
-        TID
-        UserMemory
     End Enum
 
     ''' <summary>
@@ -67,13 +65,7 @@ Namespace NorthernApex.RFID.ThingMagic
 
         Friend Function Selects(tag As C1G2.RFIDTag, bitCount As UInt32) As Boolean
             If bitCount = 0 Then Return True
-            Dim memory As UInt16()
-            Select Case Contents
-                Case SelectContents.EPC
-                    memory = tag.EPCData.AsWords()
-                Case Else
-                    memory = New UInt16() {}
-            End Select
+            Dim memory As UInt16() = If(Contents = SelectContents.EPC, tag.EPCData.AsWords(), New UInt16() {})
             Dim match As Boolean = True
             If CLng(Address) + bitCount > CLng(memory.Length) * 16 OrElse bitCount > CLng(Data.Length) * 8 Then
                 match = False
