@@ -75,18 +75,20 @@ Public MustInherit Class SQLiteConnectionManager
             Dim RetryCount As Integer = 0
 
             Do
+                RetryRequired = False
                 Try
                     ' Counted before the command runs, so the first attempt is 1 and at most five
                     ' attempts pass the RetryCount < 5 test.
                     RetryCount += 1
                     ' --- Create Command Object
-                    Dim Cmd As SQLiteCommand = mSqlConnection.CreateCommand
-                    Cmd.CommandText = CmdText
-                    Result = Cmd.ExecuteNonQuery
-                Catch ex As SqlClient.SqlException
-                    ' Only a lock error on attempts 1 to 4 asks for another pass; any other error,
+                    Using Cmd As SQLiteCommand = mSqlConnection.CreateCommand
+                        Cmd.CommandText = CmdText
+                        Result = Cmd.ExecuteNonQuery
+                    End Using
+                Catch ex As SQLiteException
+                    ' Only a busy database on attempts 1 to 4 asks for another pass; any other error,
                     ' or one on the fifth attempt, is logged instead.
-                    If (ex.Number = &HFFFFF82E) And (RetryCount < 5) Then
+                    If (ex.ResultCode = SQLiteErrorCode.Busy) And (RetryCount < 5) Then
                         LogWrite(LogLevel.Lvl_INF_INFO, "INFO ExecuteNonQuery: Database is locked, waiting to retry...")
                         RetryRequired = True
                     Else
@@ -106,9 +108,10 @@ Public MustInherit Class SQLiteConnectionManager
         SyncLock (mLockObject)
             Try
                 ' --- Create Command Object
-                Dim Cmd As SQLiteCommand = mSqlConnection.CreateCommand
-                Cmd.CommandText = CmdText
-                Result = Cmd.ExecuteScalar
+                Using Cmd As SQLiteCommand = mSqlConnection.CreateCommand
+                    Cmd.CommandText = CmdText
+                    Result = Cmd.ExecuteScalar
+                End Using
             Catch ex As Exception
                 LogException(ex, CmdText)
             End Try
@@ -174,7 +177,7 @@ Public MustInherit Class SQLiteConnectionManager
 
         ' A Char equal to Nothing is Chr(0), and that value is treated as empty.
         If (CharVal <> Nothing) Then
-            result = "'" & CharVal & "'"
+            result = "'" & CStr(CharVal).Replace("'", "''") & "'"
         ElseIf (AllowNulls) Then
             result = "NULL"
         Else
@@ -197,10 +200,10 @@ Public MustInherit Class SQLiteConnectionManager
         Return (LongVal.ToString)
     End Function
     ''' <summary>
-    ''' ToString uses the current culture, so the decimal separator in the literal follows it.
+    ''' The invariant culture writes the decimal separator as a point, whatever the current culture.
     ''' </summary>
     Public Shared Function AsValueString(DblVal As Double) As String
-        Return (DblVal.ToString)
+        Return (DblVal.ToString(Globalization.CultureInfo.InvariantCulture))
     End Function
     Public Shared Function AsValueString(UShortVal As UInt16) As String
         Return (UShortVal.ToString)
@@ -222,7 +225,7 @@ Public MustInherit Class SQLiteConnectionManager
         If (AllowNull) AndAlso (DateTimeVal = Nothing) Then
             result = "NULL"
         Else
-            result = "'" & DateTimeVal.ToString(DateFmt) & "'"
+            result = "'" & DateTimeVal.ToString(DateFmt, Globalization.CultureInfo.InvariantCulture) & "'"
         End If
 
         Return (result)
@@ -239,9 +242,8 @@ Public MustInherit Class SQLiteConnectionManager
     Public Shared Function GetStringValue(Item As Object, NULLValue As String, TrimValue As Boolean) As Object
         Dim result As Object
 
-        ' Only Nothing selects the default. DBNull.Value is not Nothing, so it reaches the
-        ' conversion.
-        If (Item Is Nothing) Then
+        ' Nothing and a database null (DBNull.Value) select the default.
+        If (Item Is Nothing) OrElse (TypeOf Item Is DBNull) Then
             result = NULLValue
         ElseIf (TrimValue) Then
             result = CStr(Item).Trim
@@ -254,7 +256,7 @@ Public MustInherit Class SQLiteConnectionManager
     Public Shared Function GetShortValue(Item As Object, NULLValue As Int16) As Integer
         Dim result As Integer
 
-        If (Item Is Nothing) Then
+        If (Item Is Nothing) OrElse (TypeOf Item Is DBNull) Then
             result = NULLValue
         Else
             result = CShort(Item)
@@ -265,7 +267,7 @@ Public MustInherit Class SQLiteConnectionManager
     Public Shared Function GetIntegerValue(Item As Object, NULLValue As Integer) As Integer
         Dim result As Integer
 
-        If (Item Is Nothing) Then
+        If (Item Is Nothing) OrElse (TypeOf Item Is DBNull) Then
             result = NULLValue
         Else
             result = CInt(Item)
@@ -276,7 +278,7 @@ Public MustInherit Class SQLiteConnectionManager
     Public Shared Function GetLongValue(Item As Object, NULLValue As Long) As Long
         Dim result As Long
 
-        If (Item Is Nothing) Then
+        If (Item Is Nothing) OrElse (TypeOf Item Is DBNull) Then
             result = NULLValue
         Else
             result = CLng(Item)
@@ -287,7 +289,7 @@ Public MustInherit Class SQLiteConnectionManager
     Public Shared Function GetUShortValue(Item As Object, NULLValue As UInt16) As Integer
         Dim result As Integer
 
-        If (Item Is Nothing) Then
+        If (Item Is Nothing) OrElse (TypeOf Item Is DBNull) Then
             result = NULLValue
         Else
             result = CUShort(Item)
@@ -295,10 +297,10 @@ Public MustInherit Class SQLiteConnectionManager
 
         Return (result)
     End Function
-    Public Shared Function GetUIntegerValue(Item As Object, NULLValue As UInt32) As Integer
-        Dim result As Integer
+    Public Shared Function GetUIntegerValue(Item As Object, NULLValue As UInt32) As UInt32
+        Dim result As UInt32
 
-        If (Item Is Nothing) Then
+        If (Item Is Nothing) OrElse (TypeOf Item Is DBNull) Then
             result = NULLValue
         Else
             result = CUInt(Item)
@@ -306,10 +308,10 @@ Public MustInherit Class SQLiteConnectionManager
 
         Return (result)
     End Function
-    Public Shared Function GetULongValue(Item As Object, NULLValue As UInt64) As Long
-        Dim result As Long
+    Public Shared Function GetULongValue(Item As Object, NULLValue As UInt64) As UInt64
+        Dim result As UInt64
 
-        If (Item Is Nothing) Then
+        If (Item Is Nothing) OrElse (TypeOf Item Is DBNull) Then
             result = NULLValue
         Else
             result = CULng(Item)
@@ -320,7 +322,7 @@ Public MustInherit Class SQLiteConnectionManager
     Public Shared Function GetDoubleValue(Item As Object, NULLValue As Double) As Double
         Dim result As Double
 
-        If (Item Is Nothing) Then
+        If (Item Is Nothing) OrElse (TypeOf Item Is DBNull) Then
             result = NULLValue
         Else
             result = CDbl(Item)
@@ -331,7 +333,7 @@ Public MustInherit Class SQLiteConnectionManager
     Public Shared Function GetDateTimeValue(Item As Object, NULLValue As Date) As Date
         Dim result As Date
 
-        If (Item Is Nothing) Then
+        If (Item Is Nothing) OrElse (TypeOf Item Is DBNull) Then
             result = NULLValue
         Else
             result = CDate(Item)
@@ -342,7 +344,7 @@ Public MustInherit Class SQLiteConnectionManager
     Public Shared Function GetBooleanValue(Item As Object, NULLValue As Boolean) As Boolean
         Dim result As Boolean
 
-        If (Item Is Nothing) Then
+        If (Item Is Nothing) OrElse (TypeOf Item Is DBNull) Then
             result = NULLValue
         Else
             result = CBool(Item)
@@ -363,7 +365,7 @@ Public MustInherit Class SQLiteConnectionManager
             If (DataBaseEx.Source Is Nothing) Then
                 LogWrite(LogLevel.Lvl_ERR_ERROR, "ERROR [Database - {1}]: {0}", DataBaseEx.Message, DataBaseEx.ErrorCode)
             Else
-                LogWrite(LogLevel.Lvl_ERR_ERROR, "ERROR [Database - {1} in {2}]: {0}", DataBaseEx.Message, DataBaseEx.Source, DataBaseEx.ErrorCode)
+                LogWrite(LogLevel.Lvl_ERR_ERROR, "ERROR [Database - {2} in {1}]: {0}", DataBaseEx.Message, DataBaseEx.Source, DataBaseEx.ErrorCode)
             End If
             If (Not String.IsNullOrEmpty(CmdText)) Then
                 LogWrite(LogLevel.Lvl_ERR_ERROR, "Command String: {0}", CmdText)

@@ -96,9 +96,11 @@ Public Class SerialNumberStore
             Dim tsnLog As TagSNLog = Nothing
 
             ' The count is re-read from the database on every pass, not taken from the decrement
-            ' in DeleteTagSNLog. The loop ends once the store is back to 100 rows.
+            ' in DeleteTagSNLog. The loop ends once the store is back to 100 rows, or when no
+            ' oldest record can be read.
             While (Me.RecordCount > 100)
                 isDone = Me.GetOldest(tsnLog)
+                If (Not isDone) Then Exit While
                 Me.DeleteTagSNLog(tsnLog.rowid)
                 Me.RecordCount = _Connection.GetRecordCount()
             End While
@@ -207,6 +209,7 @@ Public Class SerialNumberStore
             lastFileContents(4) = CByte(TagSN.SerialNumber >> 8)
             lastFileContents(5) = CByte(TagSN.SerialNumber And &HFF)
 
+            Directory.CreateDirectory(LastTagSNLogFilePath())
             File.WriteAllBytes(Path.Combine(LastTagSNLogFilePath(), LocalFileName), lastFileContents)
 
             Return True
@@ -283,19 +286,20 @@ Public Class SerialNumberStore
 
         Public Function ReadOldestRecord(ByRef TagSN As TagSNLog) As Boolean
             Try
-                Dim reader As SQLiteDataReader = Me.ExecuteQuery("")
-                If reader IsNot Nothing Then
-                    ' Only the first row is used. If there is no row, TagSN is left unchanged and
-                    ' False is returned.
-                    If reader.Read() Then
-                        TagSN = New TagSNLog()
-                        ' Database nulls become 0, DateTime.MinValue and 0.
-                        TagSN.rowid = Nz(reader(""), 0)
-                        TagSN.MfrDate = Nz(reader(""), DateTime.MinValue)
-                        TagSN.SerialNumber = CUShort(Nz(reader(""), CUShort(0)))
-                        Return True
+                Using reader As SQLiteDataReader = Me.ExecuteQuery("")
+                    If reader IsNot Nothing Then
+                        ' Only the first row is used. If there is no row, TagSN is left unchanged and
+                        ' False is returned.
+                        If reader.Read() Then
+                            TagSN = New TagSNLog()
+                            ' Database nulls become 0, DateTime.MinValue and 0.
+                            TagSN.rowid = Nz(reader(""), 0)
+                            TagSN.MfrDate = Nz(reader(""), DateTime.MinValue)
+                            TagSN.SerialNumber = CUShort(Nz(reader(""), CUShort(0)))
+                            Return True
+                        End If
                     End If
-                End If
+                End Using
             Catch ex As Exception
                 Logger.Log(LogLevel.Error, "", ex.Message)
             End Try
@@ -305,16 +309,17 @@ Public Class SerialNumberStore
         Public Function GetRecordByMfrDate(MfrDate As Date, ByRef TagSN As TagSNLog) As Boolean
             Try
                 Dim sql As String = String.Format("", Westwind.Utilities.TimeUtils.ShortDateString(MfrDate.Date, False))
-                Dim reader As SQLiteDataReader = Me.ExecuteQuery(sql)
-                If reader IsNot Nothing Then
-                    If reader.Read() Then
-                        TagSN = New TagSNLog()
-                        TagSN.rowid = Nz(reader(""), 0)
-                        TagSN.MfrDate = Nz(reader(""), DateTime.MinValue)
-                        TagSN.SerialNumber = CUShort(Nz(reader(""), CUShort(0)))
-                        Return True
+                Using reader As SQLiteDataReader = Me.ExecuteQuery(sql)
+                    If reader IsNot Nothing Then
+                        If reader.Read() Then
+                            TagSN = New TagSNLog()
+                            TagSN.rowid = Nz(reader(""), 0)
+                            TagSN.MfrDate = Nz(reader(""), DateTime.MinValue)
+                            TagSN.SerialNumber = CUShort(Nz(reader(""), CUShort(0)))
+                            Return True
+                        End If
                     End If
-                End If
+                End Using
             Catch ex As Exception
                 Logger.Log(LogLevel.Error, "", ex.Message)
             End Try

@@ -1,4 +1,7 @@
+Imports System.Data.SQLite
+Imports System.Globalization
 Imports System.IO
+Imports System.Threading
 
 Public Class SQLiteConnectionManagerTests
 
@@ -35,6 +38,59 @@ Public Class SQLiteConnectionManagerTests
         Dim store As New TestStore()
         store.OpenDatabase("Data Source=" & Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString(), "no", "such.db3") & ";FailIfMissing=True")
         Assert.False(store.IsOpen)
+    End Sub
+
+    <Fact>
+    Public Sub AWriteWaitsOutAnotherConnectionsLockAndRunsOnce()
+        Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".db3")
+        Dim store As New TestStore()
+        ' A busy database fails a command after one second instead of thirty.
+        store.OpenDatabase("Data Source=" & file & ";Default Timeout=1")
+        Try
+            store.ExecuteNonQuery("create table SN (SerialNumber integer)")
+            Dim locked As New ManualResetEventSlim()
+            Dim locker As Task = Task.Run(Sub()
+                                              Using other As New SQLiteConnection("Data Source=" & file)
+                                                  other.Open()
+                                                  Using cmd As SQLiteCommand = other.CreateCommand()
+                                                      cmd.CommandText = "begin exclusive"
+                                                      cmd.ExecuteNonQuery()
+                                                      locked.Set()
+                                                      Thread.Sleep(1500)
+                                                      cmd.CommandText = "commit"
+                                                      cmd.ExecuteNonQuery()
+                                                  End Using
+                                              End Using
+                                          End Sub)
+            Assert.True(locked.Wait(5000))
+            Dim write As Task(Of Integer) = Task.Run(Function() store.ExecuteNonQuery("insert into SN values (1)"))
+            Assert.True(write.Wait(15000))
+            Assert.Equal(1, write.Result)
+            Assert.Equal(1, store.GetTableRows("SN"))
+            locker.Wait()
+        Finally
+            store.CloseDatabase()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub NullsReadAsTheDefaultAndDoublesWriteTheSameInEveryCulture()
+        Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString() & ".db3")
+        Dim store As New TestStore()
+        store.OpenDatabase("Data Source=" & file)
+        Dim culture As CultureInfo = Thread.CurrentThread.CurrentCulture
+        Try
+            Dim nullValue As Object = store.ExecuteSingleItemQuery("select null")
+            Assert.Equal(-1, SQLiteConnectionManager.GetIntegerValue(nullValue, -1))
+            Assert.Equal("none", SQLiteConnectionManager.GetStringValue(nullValue, "none", True))
+            Assert.Equal(#2026-12-16#, SQLiteConnectionManager.GetDateTimeValue(nullValue, #2026-12-16#))
+
+            Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
+            Assert.Equal(2.5, CDbl(store.ExecuteSingleItemQuery("select " & SQLiteConnectionManager.AsValueString(2.5))))
+        Finally
+            Thread.CurrentThread.CurrentCulture = culture
+            store.CloseDatabase()
+        End Try
     End Sub
 
 End Class
