@@ -33,7 +33,7 @@ Public MustInherit Class CoreMessage
 
     Public ReadOnly Property IsError As Boolean
         Get
-            ' Only codes ordered above NONE count as errors; lower codes leave IsError false.
+            ' Only codes ordered above Success count as errors; lower codes leave IsError false.
             Return Me.ErrCode > ErrorCode.Success
         End Get
     End Property

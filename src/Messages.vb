@@ -5,6 +5,7 @@ Friend Module Messages
     Public Const HardwareChanged_Title As String = "Change Password"
     Public Const HardwareChanged_Body As String = "The new password and its confirmation do not match."
     Public Const InvalidConfig_Body As String = "The current password is not correct."
+    Public Const PasswordNotSaved_Body As String = "The new password could not be saved."
 End Module
 
 ''' <summary>
@@ -17,6 +18,7 @@ Friend Module strings
     Public Const options__cannotConnectDatabase As String = "The database cannot be used."
     Public Const options__rfidPrinterMissing As String = "No RFID device is set."
     Public Const options__widgetPrinterMissing As String = "No label device is set."
+    Public Const options__readerSettingNotNumber As String = "The reader's power, timeout and port must be numbers."
     Public Const options__statusApplicationDatabase As String = " Check the application database."
     Public Const options__statusInvalidSetting As String = " Check the settings."
     Public Const options__statusWidgetPrinter As String = " Check the label device."

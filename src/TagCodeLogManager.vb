@@ -9,20 +9,16 @@ Public Class WriteTagManager
 
     Public Sub UpsertTagRecord(TagRec As TagRecord)
         Try
-            ' Records are keyed by ToString, which includes the status, so an existing entry
-            ' matches only when original tag, status and new tag are all the same. A status
-            ' change adds a second entry rather than replacing the first.
-            If MyBase.ContainsKey(TagRec.ToString) Then
-                ' The incoming status equals the stored one here, so in effect this only
-                ' refreshes LastSeen.
-                MyBase.Item(TagRec.ToString).Update(TagRec.Status)
+            ' Records are keyed by their original tag (Key), as the reader keeps them, so a tag
+            ' already tracked keeps one entry whatever its status.
+            If MyBase.ContainsKey(TagRec.Key) Then
+                ' Takes the incoming status and refreshes LastSeen.
+                MyBase.Item(TagRec.Key).Update(TagRec.Status)
             Else
-                ' The key is fixed at insertion; changing Status afterwards does not re-key
-                ' the entry.
-                MyBase.Add(TagRec.ToString, TagRec)
+                MyBase.Add(TagRec.Key, TagRec)
             End If
         Catch ex As Exception
-            ' A record without an original tag makes ToString throw, and it ends up here
+            ' A record without an original tag makes Key throw, and it ends up here
             ' instead of being added.
             Logger.Log(Logger.LogLevel.Error, "Exception in UpsertTagRecord", ex.Message)
         End Try
@@ -376,12 +372,12 @@ Public Class TagObservation
     End Sub
 
     Public Function Clone() As TagObservation
-        ' mTagId and Antenna are not copied, so the clone's TagId is Nothing and its
-        ' TagAsString falls back to the EPCData text.
         Dim tagobsClass As TagObservation = New TagObservation()
         tagobsClass.IdentKey = Me.IdentKey
         tagobsClass.ObservationDate = Me.ObservationDate
         tagobsClass.mEPCData = Me.mEPCData
+        tagobsClass.mTagId = If(Me.mTagId Is Nothing, Nothing, Me.mTagId.Clone)
+        tagobsClass.Antenna = Me.Antenna
         tagobsClass.RFIDTID = Me.RFIDTID
         tagobsClass.StationName = Me.StationName
         tagobsClass.ObsType = Me.ObsType

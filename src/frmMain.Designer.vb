@@ -555,6 +555,7 @@ Partial Class frmMain
         Me.Controls.Add(Me.tableLayoutPanel1)
         Me.Controls.Add(Me.tabMain)
         Me.Controls.Add(Me.picLogo)
+        Me.Controls.Add(Me.statusStrip1)
         Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.lblVersion, Me.lblReaderStatus, Me.lblBarcodeStatus, Me.lblGalaxyTrackDBStatus, Me.lblBanjoDBStatus})
         Me.Font = New System.Drawing.Font(StringResources.GetString(4040), ResourceReader.ReadFloat(2340), CType(ResourceReader.ReadInt(2344), System.Drawing.FontStyle), CType(ResourceReader.ReadInt(2348), System.Drawing.GraphicsUnit), CByte(ResourceReader.ReadInt(2352)))
         Me.Icon = CType(resources.GetObject(StringResources.GetString(3940)), System.Drawing.Icon)

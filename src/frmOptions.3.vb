@@ -10,8 +10,12 @@ Partial Public Class frmOptions
             If String.Compare(txtNewPassword1.Text, txtNewPassword2.Text, ResourceReader.ReadInt(6412) <> 0) = 0 Then
                 App.Configuration.OptionsPassword = txtNewPassword1.Text
                 Dim Saved As Boolean = App.Configuration.Save()
-                ' The fields are cleared after the write, so another change needs the current
-                ' password typed again.
+                If Not Saved Then
+                    Dim R As DialogResult = MessageBox.Show(Messages.PasswordNotSaved_Body, Messages.HardwareChanged_Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Return
+                End If
+                ' The fields are cleared once the write succeeds, so another change needs the
+                ' current password typed again.
                 txtCurrentPassword.Text = Nothing
                 txtNewPassword1.Text = Nothing
                 txtNewPassword2.Text = Nothing

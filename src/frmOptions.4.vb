@@ -8,7 +8,7 @@ Partial Public Class frmOptions
     Inherits Form
 
     ''' <summary>
-    ''' Checks run in a fixed order and stop at the first failure that blocks. Four hard errors come
+    ''' Checks run in a fixed order and stop at the first failure that blocks. Five hard errors come
     ''' first, then the primary and secondary server settings, where answering Yes lets the operator
     ''' go on. Returns True only when every check passed or was accepted.
     ''' </summary>
@@ -48,6 +48,13 @@ Partial Public Class frmOptions
             Dim result = MessageBox.Show(strings.options__widgetPrinterMissing, strings.options__invalidSetting, MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
             Me.lblStatus.Text = Me.lblStatus.Text & strings.options__statusWidgetPrinter
             Me.docmPrintingWidget.Focus()
+            Return False
+
+            ' Reader settings that SaveSettings converts to numbers
+        ElseIf Not (IsNumeric(Me.txtReadPower.Text) AndAlso IsNumeric(Me.txtWritePower.Text) AndAlso IsNumeric(Me.txtReaderTimeout.Text) AndAlso IsNumeric(Me.txtReaderPort.Text)) Then
+
+            MessageBox.Show(strings.options__readerSettingNotNumber, strings.options__invalidSetting, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Me.txtReadPower.Focus()
             Return False
 
         Else

@@ -12,8 +12,7 @@ Partial Public Class frmOptions
 #End Region
 
     Private Sub SaveSettings()
-        ' Each value is assigned as it is converted, so empty or non-numeric text throws partway
-        ' through. Earlier values are then already changed, and Save is never reached.
+        ' ValidateAndSave has already refused reader fields that are not numbers.
         App.Configuration.ReaderReadPower = CInt(txtReadPower.Text)
         App.Configuration.ReaderWritePower = CInt(txtWritePower.Text)
         App.Configuration.ReaderTimeout = CDbl(txtReaderTimeout.Text)

@@ -8,7 +8,7 @@ Public Class TagRecordTests
     End Function
 
     <Fact>
-    Public Sub RecordsAreKeyedByTheirTagAndStatus()
+    Public Sub RecordsAreKeyedByTheirOriginalTag()
         Dim blank As New EPCEncoding(New UInt16() {1, 2, 3, 4, 5, 6})
         Dim tid As UInt16() = {&HE200, &H1234}
         Dim rec As New TagRecord(blank, tid, Valve(&H101))
@@ -24,14 +24,14 @@ Public Class TagRecordTests
         mgr.UpsertTagRecord(rec)
         mgr.UpsertTagRecord(New TagRecord(blank, tid, Valve(&H101)))
         Assert.Equal(1, mgr.Count)
-        ' A status change adds a second entry.
+        ' A status change updates the entry that the tag already has.
         Dim verified As New TagRecord(blank, tid, Valve(&H101))
         verified.Status = TagRecord.TagStatus.Verified
         mgr.UpsertTagRecord(verified)
-        Assert.Equal(2, mgr.Count)
+        Assert.Equal(TagRecord.TagStatus.Verified, mgr.Single().Value.Status)
         ' A record without an original tag is not added.
         mgr.UpsertTagRecord(New TagRecord("no tag", TagRecord.TagError.MultiTagError))
-        Assert.Equal(2, mgr.Count)
+        Assert.Equal(1, mgr.Count)
     End Sub
 
     <Fact>
@@ -63,10 +63,12 @@ Public Class TagRecordTests
         Assert.Equal("not a tag", obs.TagAsString)
 
         obs.TagId = tag
+        obs.Antenna = 2
         Assert.Equal(tag.AsBinaryString(), obs.EPCData)
         Dim copy As TagObservation = obs.Clone()
-        Assert.Null(copy.TagId)
-        Assert.Equal(tag.AsBinaryString(), copy.TagAsString)
+        Assert.Equal(tag, copy.TagId)
+        Assert.Equal(&H1A2US, copy.ValveTag.SerialNumber)
+        Assert.Equal(2, copy.Antenna)
     End Sub
 
 End Class

@@ -59,6 +59,19 @@ Public Class frmOptionsTests
     End Sub
 
     <Fact>
+    Public Sub OKRefusesAReaderFieldThatIsNoNumberAndChangesNothing()
+        App.Configuration.ReaderReadPower = 27
+        Using form As New frmOptions(False, New MXeControl())
+            form.Show()
+            form.txtReadPower.Text = "25"
+            form.txtReaderTimeout.Text = "soon"
+            Assert.True(ShowsMessage(Sub() form.btnOK.PerformClick()))
+            Assert.NotEqual(DialogResult.OK, form.DialogResult)
+        End Using
+        Assert.Equal(27, App.Configuration.ReaderReadPower)
+    End Sub
+
+    <Fact>
     Public Sub ThePasswordChangesOnlyWithTheCurrentOneAndAMatchingConfirmation()
         App.Configuration.OptionsPassword = "old"
         Using form As New frmOptions(False, New MXeControl())
