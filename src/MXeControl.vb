@@ -50,6 +50,7 @@ Public Class MXeControl
     Protected mNewTagToWrite As EPCEncoding
     Private mActivationKey As String
     Protected mWriteTagMgr As WriteTagManager
+    Protected mWriteTagLock As New Object
     Protected mCurrentTagRec As TagRecord
 
     Protected mIsIdle As Boolean
@@ -386,11 +387,13 @@ Public Class MXeControl
 
     ''' <summary>
     ''' Forgets the tracked tag and every stored record, so previously seen tags count as new on the
-    ''' next write.
+    ''' next write. It waits for a write pass on the reader thread to finish first.
     ''' </summary>
     Public Sub ClearWriteTagBuffer()
-        mActivationKey = Nothing
-        mWriteTagMgr = New WriteTagManager
+        SyncLock mWriteTagLock
+            mActivationKey = Nothing
+            mWriteTagMgr = New WriteTagManager
+        End SyncLock
     End Sub
 
 
@@ -455,7 +458,9 @@ Public Class MXeControl
                         ' queue at the top of the loop.
                         Case 0, 1
                         Case 2
-                            Call ProcessWriteTag()
+                            SyncLock mWriteTagLock
+                                Call ProcessWriteTag()
+                            End SyncLock
                         Case 3
                             Call ReadTagsOnAntennas(CByte(ResourceReader.ReadInt(7096)), CUShort(ResourceReader.ReadInt(7100)))
                         Case System.Threading.WaitHandle.WaitTimeout

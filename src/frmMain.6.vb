@@ -176,9 +176,10 @@ Partial Public Class frmMain
 
     Private Async Function StartTagPolling() As Task
         ' Cancelling the previous run's source makes any checks still pending from it stop, so
-        ' only the latest run stays live.
+        ' only the latest run stays live; the source is then disposed.
         If _cancellationSource IsNot Nothing Then
             _cancellationSource.Cancel()
+            _cancellationSource.Dispose()
         End If
 
         Dim cts = New CancellationTokenSource()
@@ -205,6 +206,7 @@ Partial Public Class frmMain
         If _cancellationSource Is cts Then
             _cancellationSource = Nothing
         End If
+        cts.Dispose()
 
     End Function
 

@@ -11,7 +11,7 @@ Partial Public Class frmOptions
                 App.Configuration.OptionsPassword = txtNewPassword1.Text
                 Dim Saved As Boolean = App.Configuration.Save()
                 If Not Saved Then
-                    Dim R As DialogResult = MessageBox.Show(Messages.PasswordNotSaved_Body, Messages.HardwareChanged_Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Dim R As DialogResult = MessageBox.Show(Messages.PasswordNotSaved_Body, Messages.ChangePassword_Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Return
                 End If
                 ' The fields are cleared once the write succeeds, so another change needs the
@@ -20,10 +20,10 @@ Partial Public Class frmOptions
                 txtNewPassword1.Text = Nothing
                 txtNewPassword2.Text = Nothing
             Else
-                Dim R As DialogResult = MessageBox.Show(Messages.HardwareChanged_Body, Messages.HardwareChanged_Title, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2, CType(ResourceReader.ReadInt(6428), MessageBoxOptions))
+                Dim R As DialogResult = MessageBox.Show(Messages.PasswordMismatch_Body, Messages.ChangePassword_Title, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, CType(ResourceReader.ReadInt(6428), MessageBoxOptions))
             End If
         Else
-            Dim R As DialogResult = MessageBox.Show(Messages.InvalidConfig_Body, Messages.HardwareChanged_Title, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, CType(ResourceReader.ReadInt(6444), MessageBoxOptions))
+            Dim R As DialogResult = MessageBox.Show(Messages.PasswordIncorrect_Body, Messages.ChangePassword_Title, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, CType(ResourceReader.ReadInt(6444), MessageBoxOptions))
         End If
     End Sub
 

@@ -20,9 +20,8 @@ Partial Public Class frmOptions
             ' In these four checks False is returned whichever button is pressed. Only the first
             ' failing setting is reported and focused.
             Dim result = MessageBox.Show(strings.options__cannotConnectApplication, strings.options__invalidSetting, MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
-            ' The status text is appended to, not replaced, so each failed attempt adds another
-            ' message to lblStatus.
-            Me.lblStatus.Text = Me.lblStatus.Text & strings.options__statusApplicationDatabase
+            ' The status text is replaced, so lblStatus shows only the latest failed check.
+            Me.lblStatus.Text = strings.options__statusApplicationDatabase
             Me.docmDatabaseApplication.Focus()
             Return False
 
@@ -30,7 +29,7 @@ Partial Public Class frmOptions
         ElseIf Not Me._formValidator.isValid(Me.docmDatabaseSqlite) Then
 
             Dim result = MessageBox.Show(strings.options__cannotConnectDatabase, strings.options__invalidSetting, MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
-            Me.lblStatus.Text = Me.lblStatus.Text & strings.options__statusInvalidSetting
+            Me.lblStatus.Text = strings.options__statusInvalidSetting
             Me.docmDatabaseSqlite.Focus()
             Return False
 
@@ -38,7 +37,7 @@ Partial Public Class frmOptions
         ElseIf Not Me._formValidator.isValid(Me.docmPrintingRfid) Then
 
             Dim result = MessageBox.Show(strings.options__rfidPrinterMissing, strings.options__invalidSetting, MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
-            Me.lblStatus.Text = Me.lblStatus.Text & strings.options__statusInvalidSetting
+            Me.lblStatus.Text = strings.options__statusInvalidSetting
             Me.docmPrintingRfid.Focus()
             Return False
 
@@ -46,7 +45,7 @@ Partial Public Class frmOptions
         ElseIf Not Me._formValidator.isValid(Me.docmPrintingWidget) Then
 
             Dim result = MessageBox.Show(strings.options__widgetPrinterMissing, strings.options__invalidSetting, MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
-            Me.lblStatus.Text = Me.lblStatus.Text & strings.options__statusWidgetPrinter
+            Me.lblStatus.Text = strings.options__statusWidgetPrinter
             Me.docmPrintingWidget.Focus()
             Return False
 

@@ -46,6 +46,9 @@ Partial Public Class frmOptions
         End If
 
         Dim saved As Boolean = App.Configuration.Save()
+        If Not saved Then
+            MessageBox.Show(strings.options__settingsNotSaved, strings.options__invalidSetting, MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End If
     End Sub
 
     Private Sub SelectTab(ByVal btn As Button)
