@@ -43,10 +43,10 @@ Partial Public Class frmMain
                     _tagManager.MaxImageQueueSize = App.Configuration.PrintPageBufferSize
                 End If
 
-                ' An open port is closed if its status check fails or its name differs from the
-                ' configured port. The block below then reopens it under the configured name.
+                ' An open port is closed if its name differs from the configured port. The block
+                ' below then reopens it under the configured name.
                 If _mxeControl.IsConnected Then
-                    If Not _mxeControl.IsConnected OrElse String.Compare(_mxeControl.ComPort, App.Configuration.MoxyScreenCOM, ResourceReader.ReadInt(2776) <> 0) <> 0 Then
+                    If String.Compare(_mxeControl.ComPort, App.Configuration.MoxyScreenCOM, ResourceReader.ReadInt(2776) <> 0) <> 0 Then
                         Dim closed As Boolean = _mxeControl.Stop(ResourceReader.ReadInt(2780))
                     End If
                 End If
