@@ -9,14 +9,14 @@ Imports NorthernApex.FTDI
 Partial Public Class frmMain
     Inherits Form
 
-    Private Sub SaveObservation(lock As VALVE128, tagRFID As String, obsType As TagObservation.ObservationType)
+    Private Sub SaveObservation(valve As VALVE128, tagRFID As String, obsType As TagObservation.ObservationType)
 
         Dim obs As TagObservation
         obs = New TagObservation
         obs.ObservationDate = DateTime.Now()
         obs.ObsType = obsType
         obs.RFIDTID = tagRFID
-        obs.TagId = lock
+        obs.TagId = valve
 
         obs.Antenna = ResourceReader.ReadInt(2900)
 
@@ -41,10 +41,9 @@ Partial Public Class frmMain
         Dim isProgrammed As Boolean = ResourceReader.ReadInt(2908) <> 0
 
         Try
-            Dim lock As VALVE128 = _tagManager.PeekNextTag()
-            If lock IsNot Nothing Then
-                Dim inputTID As String = lock.PartRFIDTID
-                valveBadgeIDLabel.Text = inputTID
+            Dim nextValve As VALVE128 = _tagManager.PeekNextTag()
+            If nextValve IsNot Nothing Then
+                valveBadgeIDLabel.Text = nextValve.PartRFIDTID
                 isProgrammed = ResourceReader.ReadInt(2912) <> 0
                 valveBadgeStatusLabel.Text = Nothing
             Else
@@ -115,7 +114,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub UpdateReaderStatus()
+    Private Sub UpdateBarcodeStatus()
 
         Dim isOnline As Boolean = (ResourceReader.ReadInt(2924) And &HFF) <> 0
         If _barcodeEngine IsNot Nothing Then
@@ -141,7 +140,7 @@ Partial Public Class frmMain
                 If f.Password = expectedPassword Then
                     lret = ResourceReader.ReadInt(2944) <> 0
                 Else
-                    Dim msg As DialogResult = MessageBox.Show(StringResources.GetString(6978),
+                    MessageBox.Show(StringResources.GetString(6978),
                                               StringResources.GetString(7013),
                                               CType(ResourceReader.ReadInt(2948), MessageBoxButtons),
                                               CType(ResourceReader.ReadInt(2952), MessageBoxIcon))
@@ -153,7 +152,7 @@ Partial Public Class frmMain
 
     End Function
 
-    Private Sub OnResetClicked(sender As Object, e As EventArgs) Handles btnStopScan.Click
+    Private Sub OnStopClicked(sender As Object, e As EventArgs) Handles btnStopScan.Click
         _mxeControl.StopWriteTag()
         btnWriteTag.Enabled = ResourceReader.ReadInt(2956) <> 0
         SetLabelStyle(lblMessageValue, "", Color.Black, Color.Transparent)

@@ -53,7 +53,7 @@ Partial Public Class frmMain
         End If
 
         ' Any service change, including names not listed below, starts polling if the form is
-        ' visible and polling is in state 0.
+        ' visible and no polling run is pending.
         If Visible Then
             If _cancellationSource Is Nothing Then
                 StartTagPolling()
@@ -150,7 +150,7 @@ Partial Public Class frmMain
             _activeScanner = Nothing
         End If
 
-        UpdateReaderStatus()
+        UpdateBarcodeStatus()
 
         Log.Write(LogLevel.Debug, "Barcode scanner {0} connection change on port {1} ({2}), connected = {3}", scanner.ScannerID, scanner.PortPath, scanner.ModelNumber, IIf(connected, "True", "False"))
     End Sub

@@ -47,7 +47,7 @@ Partial Public Class frmMain
                 ' below then reopens it under the configured name.
                 If _mxeControl.IsConnected Then
                     If String.Compare(_mxeControl.ComPort, App.Configuration.MoxyScreenCOM, ResourceReader.ReadInt(2776) <> 0) <> 0 Then
-                        Dim closed As Boolean = _mxeControl.Stop(ResourceReader.ReadInt(2780))
+                        _mxeControl.Stop(ResourceReader.ReadInt(2780))
                     End If
                 End If
                 ' This also runs when the port was never open, so every options change retries the
@@ -120,12 +120,12 @@ Partial Public Class frmMain
         LoadJob(txtBarcode.Text)
     End Sub
 
-    Private Sub RefreshStatus(sender As Object, e As EventArgs) Handles btnWriteTag.Click
+    Private Sub OnWriteTagClicked(sender As Object, e As EventArgs) Handles btnWriteTag.Click
         If _mxeControl IsNot Nothing Then
             tmrStatus.Enabled = ResourceReader.ReadInt(2828) <> 0
             btnStopScan.Enabled = ResourceReader.ReadInt(2832) <> 0
             SetLabelStyle(lblTagDisplayStatusMsg, StringResources.GetString(6555), Color.White, Color.Blue)
-            SetValveState(_tagManager.PeekNextTag())
+            StartWriteTag(_tagManager.PeekNextTag())
         End If
     End Sub
 
@@ -206,13 +206,13 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub SetValveState(ByVal valve As VALVE128)
+    Private Sub StartWriteTag(ByVal valve As VALVE128)
         _mxeControl.StartWriteTag(ResourceReader.ReadInt(2864), valve)
     End Sub
 
 #End Region
 
-#Region "Print Methods"
+#Region "Tag Records"
 
     Private Sub ProcessTagRecord(ByVal record As TagRecord)
 
@@ -220,14 +220,14 @@ Partial Public Class frmMain
         If record.IsSuccess Then
             SaveObservation(CType(record.NewTag, VALVE128), record.TIDAsString, TagObservation.ObservationType.Initialize)
             _processedCount += 1
-            Dim nextValve As VALVE128 = _tagManager.GetNextTag()
+            _tagManager.GetNextTag()
             SetLabelStyle(lblTagDisplayStatusMsg, StringResources.GetString(6643), Color.White, Color.Green)
             lblLastTagIdValue.Text = CType(record.NewTag, VALVE128).PartRFIDTID
             RefreshTagDisplay()
         Else
             Select Case record.ErrorCode
                 Case TagRecord.TagError.NoTagFound
-                    Dim skippedValve As VALVE128 = _tagManager.GetNextTag()
+                    _tagManager.GetNextTag()
                     RefreshTagDisplay()
                 Case TagRecord.TagError.WriteFail
 

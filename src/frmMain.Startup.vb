@@ -19,7 +19,7 @@ Partial Public Class frmMain
             Me.lblVersion.Text = String.Format(StringResources.GetString(5882), My.Application.Info.Version.ToString())
 
             UpdateStatusLabel()
-            UpdateReaderStatus()
+            UpdateBarcodeStatus()
             ShowLabelState(Me.lblReaderStatus, StringResources.GetString(3713), ResourceReader.ReadInt(2424) <> 0)
             ShowLabelState(Me.lblBarcodeStatus, StringResources.GetString(3692), ResourceReader.ReadInt(2428) <> 0)
             Me.lblTagData.Text = Nothing
@@ -100,14 +100,14 @@ Partial Public Class frmMain
     Private Sub DisconnectReader()
         Try
             If _mxeControl IsNot Nothing Then
-                ' Handlers are removed before Shutdown, so events raised during shutdown do
+                ' Handlers are removed before Stop, so events raised during shutdown do
                 ' not reach this form.
                 RemoveHandler _mxeControl.ConnectionStatusChanged, AddressOf OnConnectionStatusChanged
                 RemoveHandler _mxeControl.RFIDProcessTimeout, AddressOf OnRfidProcessTimeout
                 RemoveHandler _mxeControl.TagWriteResponse, AddressOf OnTagWriteResponse
                 _mxeControl.Stop(ResourceReader.ReadInt(2492))
             End If
-            ' If Shutdown throws, this line is skipped and the field keeps the old control.
+            ' If Stop throws, this line is skipped and the field keeps the old control.
             _mxeControl = Nothing
         Catch ex As Exception
             Logger.Log(CType(ResourceReader.ReadInt(2496), Logger.LogLevel), StringResources.GetString(6009), Me.Name, StringResources.GetString(6102), ex.Message)
@@ -134,7 +134,7 @@ Partial Public Class frmMain
                         ConfigureScanner()
                     End If
                 Next
-                UpdateReaderStatus()
+                UpdateBarcodeStatus()
             End If
         Catch ex As Exception
             Logger.Write(CType(ResourceReader.ReadInt(2536), Logger.LogLevel), StringResources.GetString(6142), Me.Name, StringResources.GetString(6195), ex.Message)
