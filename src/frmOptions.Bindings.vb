@@ -3,15 +3,14 @@ Imports App.Holders
 Partial Public Class frmOptions
     Inherits System.Windows.Forms.Form
 
-    Private Sub CheckConfigurationOnLoad(sender As Object, e As EventArgs)
+    Private Sub OnSetNewPasswordClicked(sender As Object, e As EventArgs)
         ' The password is only changed when the typed current password matches the stored one;
         ' whether case is ignored comes from a resource flag, which counts as true when nonzero.
         If String.Compare(App.Configuration.OptionsPassword, txtCurrentPassword.Text, ResourceReader.ReadInt(6408) <> 0) = 0 Then
             If String.Compare(txtNewPassword1.Text, txtNewPassword2.Text, ResourceReader.ReadInt(6412) <> 0) = 0 Then
                 App.Configuration.OptionsPassword = txtNewPassword1.Text
-                Dim Saved As Boolean = App.Configuration.Save()
-                If Not Saved Then
-                    Dim R As DialogResult = MessageBox.Show(Messages.PasswordNotSaved_Body, Messages.ChangePassword_Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                If Not App.Configuration.Save() Then
+                    MessageBox.Show(Messages.PasswordNotSaved_Body, Messages.ChangePassword_Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Return
                 End If
                 ' The fields are cleared once the write succeeds, so another change needs the
@@ -20,10 +19,10 @@ Partial Public Class frmOptions
                 txtNewPassword1.Text = Nothing
                 txtNewPassword2.Text = Nothing
             Else
-                Dim R As DialogResult = MessageBox.Show(Messages.PasswordMismatch_Body, Messages.ChangePassword_Title, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, CType(ResourceReader.ReadInt(6428), MessageBoxOptions))
+                MessageBox.Show(Messages.PasswordMismatch_Body, Messages.ChangePassword_Title, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, CType(ResourceReader.ReadInt(6428), MessageBoxOptions))
             End If
         Else
-            Dim R As DialogResult = MessageBox.Show(Messages.PasswordIncorrect_Body, Messages.ChangePassword_Title, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, CType(ResourceReader.ReadInt(6444), MessageBoxOptions))
+            MessageBox.Show(Messages.PasswordIncorrect_Body, Messages.ChangePassword_Title, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, CType(ResourceReader.ReadInt(6444), MessageBoxOptions))
         End If
     End Sub
 
@@ -95,8 +94,8 @@ Partial Public Class frmOptions
         cbBanjoUseSqlLogin.Checked = (If(App.Configuration.SecondaryIntegratedSecurity, 1, 0) = ResourceReader.ReadInt(6840))
 
         'Preserve current database connections
-        _cachedFirstValue = ConfigPaths.BuildPrimaryConnectionString()
-        _cachedSecondValue = ConfigPaths.BuildSecondaryConnectionString()
+        _cachedPrimaryConnection = ConfigPaths.BuildPrimaryConnectionString()
+        _cachedSecondaryConnection = ConfigPaths.BuildSecondaryConnectionString()
     End Sub
 
 End Class

@@ -6,10 +6,9 @@ Partial Public Class frmOptions
 	''' closed and False returned.
 	''' </summary>
 	Private Function EncryptCredentials(password As String) As Boolean
-		Dim pass As String = password
 		Try
 			Using connection As SqlClient.SqlConnection = ApplicationDatabase.GetDatabaseConnection()
-				SystemInformationManager.InitializeSystemVariable(connection, pass)
+				SystemInformationManager.InitializeSystemVariable(connection, password)
 				LocationManager.InitializeCurrentLocation(connection)
 				LogonCredentialsManager.InitializeLogonCredentials(connection)
 			End Using
@@ -18,7 +17,7 @@ Partial Public Class frmOptions
 			Return True
 
 		Catch ex As SqlClient.SqlException
-			Dim result As DialogResult = MessageBox.Show(Helpers.ErrorDecoder.DecodeGeneralException(ex), My.Resources.SQLErrorCaption, MessageBoxButtons.OK, MessageBoxIcon.Error)
+			MessageBox.Show(Helpers.ErrorDecoder.DecodeGeneralException(ex), My.Resources.SQLErrorCaption, MessageBoxButtons.OK, MessageBoxIcon.Error)
             uiSplashScreen.CloseForm()
             Return False
 

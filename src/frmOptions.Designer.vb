@@ -207,16 +207,16 @@ Partial Class frmOptions
         Me.tabDatabase.Controls.AddRange(New Control() {Me.GroupBox4, Me.GroupBox5})
 
         ' Handlers
-        AddHandler Me.btnSetNewPassword.Click, AddressOf Me.CheckConfigurationOnLoad
+        AddHandler Me.btnSetNewPassword.Click, AddressOf Me.OnSetNewPasswordClicked
         AddHandler Me.btnOK.Click, AddressOf Me.OkButton_Click
         AddHandler Me.btnCancel.Click, AddressOf Me.CancelButton_Click
         For Each b As Button In Me.tlpMenu.Controls
             AddHandler b.Click, AddressOf Me.OnButtonClick
         Next
-        AddHandler Me.cbGalaxyTrackUseSQLLogin.CheckedChanged, AddressOf Me.OnSourceToggled
-        AddHandler Me.cbBanjoUseSqlLogin.CheckedChanged, AddressOf Me.OnTargetToggled
-        AddHandler Me.btnTestGalaxyTrackSqlConnectionString.Click, AddressOf Me.OnPrimaryValidated
-        AddHandler Me.btnTestBanjoSqlConnectionString.Click, AddressOf Me.OnSecondaryValidated
+        AddHandler Me.cbGalaxyTrackUseSQLLogin.CheckedChanged, AddressOf Me.OnGalaxyTrackUseSQLLoginToggled
+        AddHandler Me.cbBanjoUseSqlLogin.CheckedChanged, AddressOf Me.OnBanjoUseSqlLoginToggled
+        AddHandler Me.btnTestGalaxyTrackSqlConnectionString.Click, AddressOf Me.OnTestGalaxyTrackConnectionClicked
+        AddHandler Me.btnTestBanjoSqlConnectionString.Click, AddressOf Me.OnTestBanjoConnectionClicked
 
         Me.ClientSize = New Size(720, 500)
         Me.Text = "Options"

@@ -18,8 +18,8 @@ Partial Public Class frmOptions
         '   Initialize button enable-disable
         '
         For Each ctrl As Control In GroupBox5.Controls
-            ' Each control in GroupBox5 is enabled only if _isInitializing is True at this point.
-            NorthernApex.Windows.Forms.FormUtilities.SetContainerAndChildControlEnabled(ctrl, _isInitializing = True)
+            ' Each control in GroupBox5 is enabled only if the dialog was opened read-only.
+            NorthernApex.Windows.Forms.FormUtilities.SetContainerAndChildControlEnabled(ctrl, _isViewOnly = True)
         Next
         _currentTab = Nothing
         '

@@ -19,7 +19,7 @@ Partial Public Class frmOptions
         App.Configuration.ReaderRetries = numReaderRetries.Value
         App.Configuration.ReaderPort = CInt(txtReaderPort.Text)
 
-        'Ticket Cleaner Connection Info
+        'GalaxyTrack Connection Info
         App.Configuration.PrimaryServer = txtGalaxyTrackSQLDataSource.Text
         App.Configuration.PrimaryDatabase = txtGalaxyTrackSqlInitialCatalog.Text
         App.Configuration.PrimaryIntegratedSecurity = (If(cbGalaxyTrackUseSQLLogin.Checked, 1, 0) = ResourceReader.ReadInt(6836))
@@ -33,7 +33,7 @@ Partial Public Class frmOptions
             App.Configuration.PrimaryPassword = txtGalaxyTrackSQLPassword.Text
         End If
 
-        'Custom DB Connection Info
+        'Banjo Connection Info
         App.Configuration.SecondaryServer = txtBanjoSqlDataSource.Text
         App.Configuration.SecondaryDatabase = txtBanjoSqlInitialCatalog.Text
         App.Configuration.SecondaryIntegratedSecurity = (If(cbBanjoUseSqlLogin.Checked, 1, 0) = ResourceReader.ReadInt(6840))
@@ -45,8 +45,7 @@ Partial Public Class frmOptions
             App.Configuration.SecondaryPassword = txtBanjoSqlPassword.Text
         End If
 
-        Dim saved As Boolean = App.Configuration.Save()
-        If Not saved Then
+        If Not App.Configuration.Save() Then
             MessageBox.Show(strings.options__settingsNotSaved, strings.options__invalidSetting, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
     End Sub
@@ -146,7 +145,7 @@ Partial Public Class frmOptions
         Return New TimeSpan(value.Hours, value.Minutes, ResourceReader.ReadInt(6856))
     End Function
 
-    Private Sub OnSourceToggled(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnGalaxyTrackUseSQLLoginToggled(ByVal sender As Object, ByVal e As EventArgs)
         pnlGalaxyTrackSQLLogin.Enabled = cbGalaxyTrackUseSQLLogin.Checked
         ' The login fields are validated only while their group is enabled. Unchecking removes
         ' them from validation.
@@ -159,7 +158,7 @@ Partial Public Class frmOptions
         End If
     End Sub
 
-    Private Sub OnTargetToggled(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnBanjoUseSqlLoginToggled(ByVal sender As Object, ByVal e As EventArgs)
         pnlBanjoSqlLogin.Enabled = cbBanjoUseSqlLogin.Checked
         If cbBanjoUseSqlLogin.Checked Then
             _formValidator.AddControl(txtBanjoSqlUser, App.Configuration.SecondaryUserName)
@@ -197,17 +196,17 @@ Partial Public Class frmOptions
         Return builder.ConnectionString
     End Function
 
-    Private Sub OnSecondaryValidated(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnTestBanjoConnectionClicked(ByVal sender As Object, ByVal e As EventArgs)
         ' The cached string changes only after a successful test, so a failed test keeps the last
         ' profile that connected.
         If DBManager.TestConnection(BuildSecondaryConnectionString()) Then
-            _cachedSecondValue = BuildSecondaryConnectionString()
+            _cachedSecondaryConnection = BuildSecondaryConnectionString()
         End If
     End Sub
 
-    Private Sub OnPrimaryValidated(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnTestGalaxyTrackConnectionClicked(ByVal sender As Object, ByVal e As EventArgs)
         If DBManager.TestConnection(BuildPrimaryConnectionString()) Then
-            _cachedFirstValue = BuildPrimaryConnectionString()
+            _cachedPrimaryConnection = BuildPrimaryConnectionString()
         End If
     End Sub
 End Class

@@ -19,7 +19,7 @@ Partial Public Class frmOptions
 
             ' In these four checks False is returned whichever button is pressed. Only the first
             ' failing setting is reported and focused.
-            Dim result = MessageBox.Show(strings.options__cannotConnectApplication, strings.options__invalidSetting, MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
+            MessageBox.Show(strings.options__cannotConnectApplication, strings.options__invalidSetting, MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
             ' The status text is replaced, so lblStatus shows only the latest failed check.
             Me.lblStatus.Text = strings.options__statusApplicationDatabase
             Me.docmDatabaseApplication.Focus()
@@ -28,7 +28,7 @@ Partial Public Class frmOptions
             ' SQLite database cannot be used
         ElseIf Not Me._formValidator.isValid(Me.docmDatabaseSqlite) Then
 
-            Dim result = MessageBox.Show(strings.options__cannotConnectDatabase, strings.options__invalidSetting, MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
+            MessageBox.Show(strings.options__cannotConnectDatabase, strings.options__invalidSetting, MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
             Me.lblStatus.Text = strings.options__statusInvalidSetting
             Me.docmDatabaseSqlite.Focus()
             Return False
@@ -36,7 +36,7 @@ Partial Public Class frmOptions
             ' RFID printer
         ElseIf Not Me._formValidator.isValid(Me.docmPrintingRfid) Then
 
-            Dim result = MessageBox.Show(strings.options__rfidPrinterMissing, strings.options__invalidSetting, MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
+            MessageBox.Show(strings.options__rfidPrinterMissing, strings.options__invalidSetting, MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
             Me.lblStatus.Text = strings.options__statusInvalidSetting
             Me.docmPrintingRfid.Focus()
             Return False
@@ -44,7 +44,7 @@ Partial Public Class frmOptions
             ' Widget printer
         ElseIf Not Me._formValidator.isValid(Me.docmPrintingWidget) Then
 
-            Dim result = MessageBox.Show(strings.options__widgetPrinterMissing, strings.options__invalidSetting, MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
+            MessageBox.Show(strings.options__widgetPrinterMissing, strings.options__invalidSetting, MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
             Me.lblStatus.Text = strings.options__statusWidgetPrinter
             Me.docmPrintingWidget.Focus()
             Return False
@@ -83,7 +83,7 @@ Partial Public Class frmOptions
             ' blocks with an OK-only error, unlike the server and database warnings.
             If Me.cbGalaxyTrackUseSQLLogin.Checked Then
                 If Not Me._formValidator.isValid(Me.txtGalaxyTrackSQLUser) Then
-                    Dim result = MessageBox.Show(strings.options__primaryUserMissing, strings.options__invalidSetting, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show(strings.options__primaryUserMissing, strings.options__invalidSetting, MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Me.ResetButtons(Me.btnOK)
                     Me.txtGalaxyTrackSQLUser.Focus()
                     Return False
@@ -97,7 +97,7 @@ Partial Public Class frmOptions
             End If
 
             ' Primary connection changed
-            If String.Compare(Me._cachedFirstValue, Me.BuildPrimaryConnectionString(), False) <> 0 AndAlso MessageBox.Show(strings.options__primaryConnectionChanged, strings.options__confirmSettings, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly) <> DialogResult.Yes Then
+            If String.Compare(Me._cachedPrimaryConnection, Me.BuildPrimaryConnectionString(), False) <> 0 AndAlso MessageBox.Show(strings.options__primaryConnectionChanged, strings.options__confirmSettings, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly) <> DialogResult.Yes Then
                 ' Declining a changed primary connection stops before any secondary check runs.
                 ' AndAlso shows the prompt only when the built string differs, so an unchanged
                 ' connection never asks.
@@ -127,7 +127,7 @@ Partial Public Class frmOptions
 
                 If Me.cbBanjoUseSqlLogin.Checked Then
                     If Not Me._formValidator.isValid(Me.txtBanjoSqlUser) Then
-                        Dim result = MessageBox.Show(strings.options__secondaryUserMissing, strings.options__invalidSetting, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        MessageBox.Show(strings.options__secondaryUserMissing, strings.options__invalidSetting, MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Me.ResetButtons(Me.btnOK)
                         Me.txtBanjoSqlUser.Focus()
                         Return False
@@ -141,7 +141,7 @@ Partial Public Class frmOptions
                 End If
 
                 ' Secondary connection changed
-                If String.Compare(Me._cachedSecondValue, Me.BuildSecondaryConnectionString(), False) <> 0 Then
+                If String.Compare(Me._cachedSecondaryConnection, Me.BuildSecondaryConnectionString(), False) <> 0 Then
                     ' The comparison is case-sensitive, so a change only in letter case still asks
                     ' for confirmation.
                     If MessageBox.Show(strings.options__secondaryConnectionChanged, strings.options__confirmSettings, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly) <> DialogResult.Yes Then

@@ -60,11 +60,11 @@ Partial Public Class frmOptions
     ''' False by default. The constructor sets it from the ViewOnly argument, so True means the
     ''' dialog was opened read-only.
     ''' </summary>
-    Private _isInitializing As Boolean = False
+    Private _isViewOnly As Boolean = False
 
     Private _formValidator As NorthernApex.Windows.Forms.FormValidator
-    Private _cachedFirstValue As String
-    Private _cachedSecondValue As String
+    Private _cachedPrimaryConnection As String
+    Private _cachedSecondaryConnection As String
 
 #End Region
 
@@ -76,17 +76,15 @@ Partial Public Class frmOptions
     ''' </summary>
     Public Sub New(ViewOnly As Boolean, ByRef M5eCtrl As MXeControl)
         InitializeComponent()
-        ' The flag holds ViewOnly directly. Any check of _isInitializing is therefore testing
-        ' read-only mode.
-        _isInitializing = ViewOnly
+        _isViewOnly = ViewOnly
         ' Keeps the same control object the caller holds, so reader settings changed here act on
         ' the caller's reader.
         _mxeControl = M5eCtrl
 
         ' Subscribing makes the reader control hold a reference to this form. Its ReaderInformationChange
         ' and RFIDTagsRead events reach this instance for as long as these handlers stay attached.
-        AddHandler M5eCtrl.ReaderInformationChange, AddressOf APIEResult
-        AddHandler M5eCtrl.RFIDTagsRead, AddressOf OmniViserRead
+        AddHandler M5eCtrl.ReaderInformationChange, AddressOf OnReaderInformationChange
+        AddHandler M5eCtrl.RFIDTagsRead, AddressOf OnRFIDTagsRead
     End Sub
 
 #End Region
@@ -96,9 +94,9 @@ Partial Public Class frmOptions
     ''' <summary>
     ''' Raised on the reader thread; shows the reader's serial number.
     ''' </summary>
-    Private Sub APIEResult(sender As MXeControl, ReaderInfo As NorthernApex.RFID.ThingMagic.ReaderInformation, ReaderSerialNumber As String)
+    Private Sub OnReaderInformationChange(sender As MXeControl, ReaderInfo As NorthernApex.RFID.ThingMagic.ReaderInformation, ReaderSerialNumber As String)
         If InvokeRequired Then
-            BeginInvoke(New MXeControl.ReaderInformationChangeDelegate(AddressOf APIEResult), sender, ReaderInfo, ReaderSerialNumber)
+            BeginInvoke(New MXeControl.ReaderInformationChangeDelegate(AddressOf OnReaderInformationChange), sender, ReaderInfo, ReaderSerialNumber)
             Return
         End If
         lblRG900Info.Text = ReaderSerialNumber
@@ -107,9 +105,9 @@ Partial Public Class frmOptions
     ''' <summary>
     ''' Raised on the reader thread; shows how many tags were read.
     ''' </summary>
-    Private Sub OmniViserRead(sender As MXeControl, TagList As List(Of MXeControl.TagActivity))
+    Private Sub OnRFIDTagsRead(sender As MXeControl, TagList As List(Of MXeControl.TagActivity))
         If InvokeRequired Then
-            BeginInvoke(New MXeControl.RFIDTagsReadDelegate(AddressOf OmniViserRead), sender, TagList)
+            BeginInvoke(New MXeControl.RFIDTagsReadDelegate(AddressOf OnRFIDTagsRead), sender, TagList)
             Return
         End If
         lblRG900Status.Text = TagList.Count.ToString()

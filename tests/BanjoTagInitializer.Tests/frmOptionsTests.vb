@@ -78,16 +78,16 @@ Public Class frmOptionsTests
             form.txtCurrentPassword.Text = "wrong"
             form.txtNewPassword1.Text = "new"
             form.txtNewPassword2.Text = "new"
-            Assert.True(ShowsMessage(Sub() CallPrivate(form, "CheckConfigurationOnLoad", Nothing, EventArgs.Empty)))
+            Assert.True(ShowsMessage(Sub() CallPrivate(form, "OnSetNewPasswordClicked", Nothing, EventArgs.Empty)))
             Assert.Equal("old", App.Configuration.OptionsPassword)
 
             form.txtCurrentPassword.Text = "old"
             form.txtNewPassword2.Text = "other"
-            Assert.True(ShowsMessage(Sub() CallPrivate(form, "CheckConfigurationOnLoad", Nothing, EventArgs.Empty)))
+            Assert.True(ShowsMessage(Sub() CallPrivate(form, "OnSetNewPasswordClicked", Nothing, EventArgs.Empty)))
             Assert.Equal("old", App.Configuration.OptionsPassword)
 
             form.txtNewPassword2.Text = "new"
-            Assert.False(ShowsMessage(Sub() CallPrivate(form, "CheckConfigurationOnLoad", Nothing, EventArgs.Empty)))
+            Assert.False(ShowsMessage(Sub() CallPrivate(form, "OnSetNewPasswordClicked", Nothing, EventArgs.Empty)))
             Assert.Equal("new", App.Configuration.OptionsPassword)
             Assert.Equal("new", AppSettings.Load().OptionsPassword)
             Assert.Equal("", form.txtCurrentPassword.Text)
