@@ -130,20 +130,20 @@ Partial Public Class DBManager
         Return Result
     End Function
 
-    Private Shared Sub SetStatusFromConnection(SS As ServiceStatus, cs As Boolean, ErrMsg As String)
-        Dim CS2 = ServiceStatus.ServiceState.Unknown
+    Private Shared Sub SetStatusFromConnection(SS As ServiceStatus, isOpen As Boolean, ErrMsg As String)
+        Dim newState = ServiceStatus.ServiceState.Unknown
         SS.ErrMsg = ErrMsg
 
-        If cs Then
-            CS2 = ServiceStatus.ServiceState.Open
+        If isOpen Then
+            newState = ServiceStatus.ServiceState.Open
         Else
-            CS2 = ServiceStatus.ServiceState.Closed
+            newState = ServiceStatus.ServiceState.Closed
         End If
 
         ' The event fires only on an Open/Closed transition, so repeated failures do not
         ' re-raise it, but ErrMsg above is still overwritten on every call.
-        If Not (SS.State = CS2) Then
-            SS.State = CS2
+        If Not (SS.State = newState) Then
+            SS.State = newState
             RaiseEvent DBConnectionStateChange(SS)
         End If
     End Sub
@@ -171,10 +171,10 @@ Partial Public Class DBManager
         Return Result
     End Function
 
-    Friend Shared Function IsServiceRunning(cs As String) As Boolean
+    Friend Shared Function IsServiceRunning(serviceName As String) As Boolean
         ' This matches service names, not connection strings. An unknown name counts as
         ' running, so callers never block on a service this class does not track.
-        Select Case cs
+        Select Case serviceName
             Case GalaxyTrackDB_ServiceName
                 Return GalaxyTrack_Db_Status.State = ServiceStatus.ServiceState.Open
             Case BanjoDB_ServiceName

@@ -98,7 +98,7 @@ Public Class SerialNumberStore
             ' The count is re-read from the database on every pass, not taken from the decrement
             ' in DeleteTagSNLog. The loop ends once the store is back to 100 rows, or when no
             ' oldest record can be read.
-            While (Me.RecordCount > 100)
+            While (Me.RecordCount > MaxStoreSize)
                 isDone = Me.GetOldest(tsnLog)
                 If (Not isDone) Then Exit While
                 Me.DeleteTagSNLog(tsnLog.rowid)

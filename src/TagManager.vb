@@ -108,7 +108,6 @@ Public Class TagManager
     End Function
 
     Protected Function Build(ByRef CurMfrDateTime As DateTime, ByRef CurSerialNumber As UInt16) As NorthernApex.Banjo.VALVE128
-        Dim TodayDTS As DateTime = DateTime.Today
         CurMfrDateTime = mLastMfrDate
         CurSerialNumber = mLastSerialNumber
         ' Only the date parts are compared. On the first call of a new day, the store supplies the
